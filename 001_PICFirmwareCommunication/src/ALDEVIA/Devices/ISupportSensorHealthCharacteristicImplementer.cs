@@ -1,0 +1,10 @@
+namespace ALDEVIA.Devices
+{
+    /// <summary>
+    /// Internal counterpart of ISupportSensorHealth.
+    /// </summary>
+    internal interface ISupportSensorHealthCharacteristicImplementer
+    {
+        string GetChannelXSensorHealth(int channelNumber);
+    }
+}

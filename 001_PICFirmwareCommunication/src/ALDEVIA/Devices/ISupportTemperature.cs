@@ -1,0 +1,10 @@
+namespace ALDEVIA.Devices
+{
+    /// <summary>
+    /// Temperature of the device itself.
+    /// </summary>
+    public interface ISupportTemperature
+    {
+        double GetDeviceTemperature();
+    }
+}

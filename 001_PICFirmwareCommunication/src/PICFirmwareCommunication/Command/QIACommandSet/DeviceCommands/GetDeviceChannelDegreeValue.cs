@@ -1,0 +1,23 @@
+using PICFirmwareCommunication.PayLoadConversion;
+
+namespace PICFirmwareCommunication.Command.QIACommandSet.DeviceCommands
+{
+    /// <summary>
+    /// Opcode 0x01/0x4F. It takes a one-byte channel argument, and the four-byte reply is read as a
+    /// float.
+    /// </summary>
+    internal class GetDeviceChannelDegreeValue : CommandBase, ISupportChannel
+    {
+        public int Channel { get; set; }
+        public override void InitializeProperties()
+        {
+            _commandHigh = 0x01;
+            _commandLow = 0x4F;
+            SendSize = 6;
+            ReceiveSize = 9;
+            PayloadSize = 4;
+            ArgumentSize = 1;
+            returnValueConverter = new PICFirmwareCommunication.PayLoadConversion.HexToFloatConverter();
+        }
+    }
+}

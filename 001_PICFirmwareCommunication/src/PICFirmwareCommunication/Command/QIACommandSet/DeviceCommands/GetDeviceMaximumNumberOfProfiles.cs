@@ -1,0 +1,21 @@
+using PICFirmwareCommunication.PayLoadConversion;
+
+namespace PICFirmwareCommunication.Command.QIACommandSet.DeviceCommands
+{
+    /// <summary>
+    /// Opcode 0x01/0x07. It takes no argument, and the one-byte reply is read as an integer.
+    /// </summary>
+    internal class GetDeviceMaximumNumberOfProfiles : CommandBase
+    {
+        public override void InitializeProperties()
+        {
+            _commandHigh = 0x01;
+            _commandLow = 0x07;
+            SendSize = 5;
+            ReceiveSize = 6;
+            PayloadSize = 1;
+            ArgumentSize = 0;
+            returnValueConverter = new PICFirmwareCommunication.PayLoadConversion.HexToIntegerConverter();
+        }
+    }
+}

@@ -1,0 +1,25 @@
+using PICFirmwareCommunication.Command;
+using PICFirmwareCommunication.PayLoadConversion;
+
+namespace PICFirmwareCommunication.Command.QIACommandSet.ProfileCommands
+{
+    /// <summary>
+    /// Reads a one-byte integer state for one profile.
+    /// </summary>
+    internal class GetProfileXAveragingState : CommandBase, ISupportProfile
+    {
+        public override void InitializeProperties()
+        {
+            //set the high and low command values.
+            _commandHigh = 0x03;
+            _commandLow = 0x26;
+            SendSize = 6;
+            ReceiveSize = 6;
+            PayloadSize = 1;
+            ArgumentSize = 1;
+            returnValueConverter = new HexToIntegerConverter();
+        }
+
+        public byte Profile { get; set; }
+    }
+}

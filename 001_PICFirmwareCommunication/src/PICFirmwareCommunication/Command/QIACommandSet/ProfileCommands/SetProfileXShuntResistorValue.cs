@@ -1,0 +1,22 @@
+using PICFirmwareCommunication.PayLoadConversion;
+
+namespace PICFirmwareCommunication.Command.QIACommandSet.ProfileCommands
+{
+    /// <summary>
+    /// Opcode 0x04/0x15 with a two-byte value, so 5 + 1 + 2 = 8 bytes are sent.
+    /// </summary>
+    internal class SetProfileXShuntResistorValue : CommandBase, ISupportProfile
+    {
+        public byte Profile { get; set; }
+
+        public override void InitializeProperties()
+        {
+            _commandHigh = 0x04;
+            _commandLow = 0x15;
+            SendSize = 8;
+            ReceiveSize = 5;
+            PayloadSize = 2;
+            ArgumentSize = 1;
+        }
+    }
+}

@@ -1,0 +1,22 @@
+using PICFirmwareCommunication.Command;
+using PICFirmwareCommunication.PayLoadConversion;
+
+namespace PICFirmwareCommunication.Command.QIACommandSet.SystemCommands
+{
+    /// <summary>
+    /// Sends one payload byte set through SetPayloadValue, giving a frame of 5 plus 1, which is 6.
+    /// </summary>
+    internal class SetSystemControlDevice : CommandBase
+    {
+        public override void InitializeProperties()
+        {
+            //set the high and low command values.
+            _commandHigh = 0x00;
+            _commandLow = 0x00;
+            SendSize = 6;
+            ReceiveSize = 5;
+            PayloadSize = 1;
+            ArgumentSize = 0;
+        }
+    }
+}

@@ -1,0 +1,31 @@
+using PICFirmwareCommunication.Command;
+using PICFirmwareCommunication.PayLoadConversion;
+
+namespace PICFirmwareCommunication.IDCCommands.GetCommands
+{
+    /// <summary>
+    /// Sends 7 bytes with no payload, since 5 framing bytes plus 2 arguments fill it. The 4-byte
+    /// payload size sizes the reply value: 9 = 5 + 4.
+    /// </summary>
+    class GetChannelXAnalogToDigitalConversionAtPointXCommand : CommandBase, ISupportProfile
+    {
+        public byte Profile { get; set; }
+
+        public override void InitializeProperties()
+        {
+            _commandHigh = 0x01;
+            _commandLow = 0x21;
+            SendSize = 0x07;
+            ReceiveSize = 0x09;
+            PayloadSize = 4;
+            ArgumentSize = 2;
+            returnValueConverter = new HexToUIntConverter();
+        }
+
+        public override byte[] ToByteArray()
+        {
+            _arguementData[0] = Profile;
+            return base.ToByteArray();
+        }
+    }
+}

@@ -1,0 +1,30 @@
+using PICFirmwareCommunication.Command;
+using PICFirmwareCommunication.PayLoadConversion;
+
+namespace PICFirmwareCommunication.IDCCommands.SetCommands
+{
+    /// <summary>
+    /// Only argument byte 0 is set here, to the profile. The second argument byte stays zero.
+    /// </summary>
+    class SetChannelXChannelNumberCommand : CommandBase, ISupportProfile
+    {
+        public byte Profile { get; set; }
+
+        public override void InitializeProperties()
+        {
+            _commandHigh = 0x02;
+            _commandLow = 0x10;
+            SendSize = 0x07;
+            ReceiveSize = 0x06;
+            PayloadSize = 1;
+            ArgumentSize = 2;
+            returnValueConverter = new NullConverter();
+        }
+
+        public override byte[] ToByteArray()
+        {
+            _arguementData[0] = Profile;
+            return base.ToByteArray();
+        }
+    }
+}

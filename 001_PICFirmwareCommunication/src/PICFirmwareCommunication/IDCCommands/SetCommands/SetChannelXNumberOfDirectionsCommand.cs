@@ -1,0 +1,24 @@
+using PICFirmwareCommunication.Command;
+using PICFirmwareCommunication.PayLoadConversion;
+
+namespace PICFirmwareCommunication.IDCCommands.SetCommands
+{
+    /// <summary>
+    /// Sends 7 bytes: 5 framing bytes, one profile argument byte and one payload byte.
+    /// </summary>
+    class SetChannelXNumberOfDirectionsCommand : CommandBase, ISupportProfile
+    {
+        public byte Profile { get; set; }
+
+        public override void InitializeProperties()
+        {
+            _commandHigh = 0x02;
+            _commandLow = 0x14;
+            SendSize = 0x07;
+            ReceiveSize = 0x05;
+            PayloadSize = 1;
+            ArgumentSize = 1;
+            returnValueConverter = new NullConverter();
+        }
+    }
+}

@@ -1,0 +1,15 @@
+using PICFirmwareCommunication.CommonEnums;
+using PICFirmwareCommunication.UtilityClasses;
+
+namespace PICFirmwareCommunication.PayLoadConversion
+{
+    class RawDecimalByteValue : PayloadValueConverter
+    {
+        public override object ConvertValue(byte[] responseData, int payloadSize)
+        {
+            // Only the first payload byte is returned.
+            var commBufferSize = responseData.Length - payloadSize - 1;
+            return responseData[commBufferSize];            
+        }
+    }
+}
