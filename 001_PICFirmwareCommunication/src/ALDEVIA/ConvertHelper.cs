@@ -1,5 +1,4 @@
 using PICFirmwareCommunication.Command.QIACommandSet.DeviceCommands;
-using PICFirmwareCommunication.Exception;
 using PICFirmwareCommunication.PayLoadConversion;
 using System;
 using System.Reflection.Emit;

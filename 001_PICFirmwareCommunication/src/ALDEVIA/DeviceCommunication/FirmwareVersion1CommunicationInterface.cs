@@ -6,6 +6,8 @@ using PICFirmwareCommunication.CommonEnums;
 
 namespace ALDEVIA.DeviceCommunication
 {
+    using CommonEnums = global::PICFirmwareCommunication.CommonEnums.CommonEnums;
+
     /// <summary>
     /// Connects through IDCCommandSetVersion4 using a device handle. _portIsOpen tracks whether
     /// that handle is currently in use.

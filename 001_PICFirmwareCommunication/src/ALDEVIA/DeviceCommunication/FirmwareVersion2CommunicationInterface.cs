@@ -383,7 +383,7 @@ namespace ALDEVIA.DeviceCommunication
         /// </summary>
         private int DetermineTrueLoadingPointNumber(int relativePointIndex, CalibrationDirections direction, int numberOfLoadingPoints)
         {
-            if (direction == CalibrationDirections.Clockwise)
+            if (direction == CalibrationDirections.Positive)
                 return relativePointIndex;
             else
                 return relativePointIndex + numberOfLoadingPoints;
@@ -396,7 +396,7 @@ namespace ALDEVIA.DeviceCommunication
         /// </summary>
         private int DetermineTrueDACLoadingPointNumber(int relativePointIndex, CalibrationDirections direction, int numberOfLoadingPoints)
         {
-            if (direction == CalibrationDirections.Clockwise)
+            if (direction == CalibrationDirections.Positive)
                 return relativePointIndex;
             else
                 return relativePointIndex + (numberOfLoadingPoints - 1);
@@ -1988,7 +1988,7 @@ namespace ALDEVIA.DeviceCommunication
             commandExecutionService.OpenPort(_systemIndex);
             if (requireTImeout)
             {
-                commandExecutionService.ExecuteCommandWithTimeout(command, out output, 8000, responsePacket: true);
+                commandExecutionService.ExecuteCommandWithTimeout(command, out output, 8000, canFail: true);
             }
             commandExecutionService.ExecuteCommand(command, out output);
             return (byte[])output;
@@ -2005,7 +2005,7 @@ namespace ALDEVIA.DeviceCommunication
             commandExecutionService.OpenPort(_systemIndex);
             if (requireTImeout)
             {
-                commandExecutionService.ExecuteCommandWithTimeout(command, out output, 8000, responsePacket: true);
+                commandExecutionService.ExecuteCommandWithTimeout(command, out output, 8000, canFail: true);
             }
             commandExecutionService.ExecuteCommand(command, out output);
             return (byte[])output;

@@ -915,7 +915,7 @@ namespace ALDEVIA.DeviceCommunication
             string response;
 
             // Tension point 0 is read from the offset value, not from a loading point slot.
-            if (calibrationPoint == 0 && direction == CalibrationDirections.Tension)
+            if (calibrationPoint == 0 && direction == CalibrationDirections.Positive)
             {
                 response = dll.Get_Offset_Value((IntPtr)_deviceHandle, (byte)profileNumber);
             }

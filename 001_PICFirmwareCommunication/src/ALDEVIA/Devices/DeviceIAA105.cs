@@ -1,5 +1,4 @@
 using ALDEVIA.DeviceCommunication;
-using ALDEVIA.FirmwareFiles.Enums;
 using ALDEVIA.LookUpTables;
 using ALDEVIA.LookUpTables.Gen1LookupTables;
 using System;

@@ -1,6 +1,4 @@
 using ALDEVIA.DeviceCommunication;
-using ALDEVIA.InstrumentProfileModel;
-using ALDEVIA.InstrumentProfileModel.ProfileCalibrationModel;
 using ALDEVIA.LookUpTables;
 using System;
 using System.Collections.Generic;
@@ -164,7 +162,7 @@ namespace ALDEVIA.Devices
             // After writing the unit, raises a property-changed notification for UnitOfMeasure so
             // bound views refresh.
             DigitalAttributeBase.SetProfileXUnitOfMeasure(unitOfMeasure, profileNumber);
-            RaisePropertyChanged(nameof(UnitOfMeasure));
+            RaisePropertyChanged("UnitOfMeasure");
         }
 
         public string GetProfileXSamplingRate(int profileNumber)

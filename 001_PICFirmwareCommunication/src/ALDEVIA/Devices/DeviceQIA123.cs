@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using ALDEVIA.DeviceCommunication;
-using ALDEVIA.Digitals.Services;
 using ALDEVIA.LookUpTables;
 
 namespace ALDEVIA.Devices

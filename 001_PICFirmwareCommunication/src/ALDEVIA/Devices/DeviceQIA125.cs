@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using ALDEVIA.DeviceCommunication;
-using ALDEVIA.Digitals.Services;
 
 
 namespace ALDEVIA.Devices

@@ -7,7 +7,7 @@ namespace ALDEVIA.Devices
     /// <summary>
     /// Factory for the QIA125. It covers analog and digital reading, temperature and sensor health.
     /// </summary>
-    internal class DeviceQIA125Factory : DeviceFactory, ICreateAnalogCharacteristicImplementer, ICreateDigitalCharacteristicImplementer, ICreateCurrentInputImplemente
+    internal class DeviceQIA125Factory : DeviceFactory, ICreateAnalogCharacteristicImplementer, ICreateDigitalCharacteristicImplementer, ICreateCurrentInputImplementer
     {
         internal DeviceQIA125Factory(DeviceCommunicationInterface dci) : base(dci) { }
 

@@ -1,5 +1,4 @@
 using ALDEVIA.DeviceCommunication;
-using ALDEVIA.DeviceCommunication.DeviceCharacteristics;
 using ALDEVIA.LookUpTables;
 using ALDEVIA.Models.Encoder;
 using System;

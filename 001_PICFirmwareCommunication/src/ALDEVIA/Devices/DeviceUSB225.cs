@@ -1,6 +1,5 @@
 using ALDEVIA.DeviceCommunication;
 using ALDEVIA.LookUpTables;
-using ALDEVIA.StreamingAPI;
 using Newtonsoft.Json.Linq;
 using System;
 using System.Collections.Generic;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using ALDEVIA.DeviceCommunication;
-using ALDEVIA.FirmwareFiles.Enums;
 using ALDEVIA.LookUpTables;
 using ALDEVIA.Devices;
 
@@ -237,7 +236,7 @@ namespace ALDEVIA.Devices
             DigitalAttributeBase.SetProfileXUnitOfMeasure(unitOfMeasure, profile);
             // The change notification uses the name UnitOfMeasure even though no property of that
             // name is declared in this class.
-            RaisePropertyChanged(nameof(UnitOfMeasure));
+            RaisePropertyChanged("UnitOfMeasure");
         }
 
         public void SetChannelXSamplingRate(int channelNumber, string samplesPerSecond)
@@ -257,7 +256,7 @@ namespace ALDEVIA.Devices
         {
             var profile = GetProfileNumberForChannel(channelNumber);
             DigitalAttributeBase.SetProfileXUnitOfMeasure(value, profile);
-            RaisePropertyChanged(nameof(UnitOfMeasure));
+            RaisePropertyChanged("UnitOfMeasure");
         }
 
         public UnitsOfMeasure GetChannelXUnitOfMeasure(int channelNumber)

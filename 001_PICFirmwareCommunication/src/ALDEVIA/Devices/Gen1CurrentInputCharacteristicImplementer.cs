@@ -24,12 +24,12 @@ namespace ALDEVIA.Devices
         {
             // Returns the cached value with no device read, so it reflects only the
             // construction-time read and later successful sets.
-            return GetProfileCalibrationMode<ISupportCurrentInputProfileCalibrationModel>(profieNumber).CurrentInput;
+            return GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profieNumber).CurrentInput;
         }
 
         public void SetProfileXCurrentInput(string value, int profileNUmber)
         {
-            var profileToSet = GetProfileCalibrationMode<ISupportCurrentInputProfileCalibrationModel>(profileNUmber);
+            var profileToSet = GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profileNUmber);
             var keyToWrite = profileToSet.CurrentInputLUT.DetermineKeyFromValue(value);
   
             // A null key means the value is not in the table; then nothing is written and the
@@ -39,7 +39,7 @@ namespace ALDEVIA.Devices
                 var dciToUse = DCI as IFirmwareVersion2CommunicationInterface;
                 dciToUse.SetProfileXCurrentInput(profileNUmber, (int)keyToWrite);
                 // The cache is updated only after the device write, so it matches what was sent.
-                GetProfileCalibrationMode<ISupportCurrentInputProfileCalibrationModel>(profileNUmber).CurrentInput = value;
+                GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profileNUmber).CurrentInput = value;
             }
         }
     }

@@ -1,6 +1,5 @@
 using ALDEVIA.DeviceCommunication;
 using ALDEVIA.LookUpTables;
-using PICFirmwareCommunication.Stream;
 using System;
 using System.Collections.Generic;
 using System.Linq;

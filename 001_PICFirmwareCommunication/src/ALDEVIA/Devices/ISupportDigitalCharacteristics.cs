@@ -1,4 +1,3 @@
-using ALDEVIA.DataModels;
 using System;
 using System.Collections.Generic;
 

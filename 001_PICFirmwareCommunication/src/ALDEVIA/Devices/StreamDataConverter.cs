@@ -1,4 +1,3 @@
-using ALDEVIA.USBDLL.USB225MaxSPS.InformationClasses;
 using Newtonsoft.Json;
 using System;
 using System.Collections.Generic;

@@ -1,5 +1,3 @@
-using ALDEVIA.Devices.UnitConversion;
-
 namespace ALDEVIA.Units {
     internal class Gram : Unit {
         public override int code { get; } = 1;

@@ -1,5 +1,3 @@
-using ALDEVIA.Devices.UnitConversion;
-
 namespace ALDEVIA.Units {
     /// <summary>
     /// Each unit exposes a numeric code.

@@ -1,6 +1,5 @@
 using ALDEVIA.CommonEnums;
 using ALDEVIA.Devices;
-using PICFirmwareCommunication.Commands.Factories;
 using PICFirmwareCommunication.PayLoadConversion;
 using System.Linq;
 

@@ -1,7 +1,5 @@
 using ALDEVIA.CommonEnums;
 using ALDEVIA.Devices;
-using ALDEVIA.Devices.DataLogging;
-using ALDEVIA.Devices.Interface;
 using System.Text;
 
 namespace ALDEVIA.Models.Encoder {

@@ -1,6 +1,5 @@
 using ALDEVIA.CommonEnums;
 using ALDEVIA.Devices;
-using ALDEVIA.Services.StreamingServices.Gen1StreamDataConverter.QMB60StreamingService;
 using PICFirmwareCommunication.PayLoadConversion;
 using System;
 using System.Collections.Generic;

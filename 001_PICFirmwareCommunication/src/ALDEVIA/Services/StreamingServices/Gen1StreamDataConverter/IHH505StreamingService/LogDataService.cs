@@ -1,17 +1,12 @@
 using ALDEVIA.CommonEnums;
 using ALDEVIA.Devices;
-using ALDEVIA.Devices.DataLogging;
-using ALDEVIA.Devices.UnitConversion;
-using ALDEVIA.Devices.Units;
 using ALDEVIA.Models.DataLogging;
-using ALDEVIA.Models.Device;
 using ALDEVIA.Models;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Globalization;
 using ALDEVIA.Services.StreamingServices.Gen1StreamDataConverter.IHH505StreamingService;
-using ALDEVIA.Services.StreamingServices.Gen1StreamDataConverter.QMB60StreamingService;
 
 namespace ALDEVIA.Services.StreamingServices.Gen1StreamDataConverter.IHH505StreamingService {
     /// <summary>
