@@ -85,7 +85,7 @@ Partial Public Class USB_DLL
                         ' resistance in the low two bits, so it cannot spill into the sensitivity.
                         Call Write_EEPROM_Register(DeviceHandle, 98, 255, (0 + Sensitivity * 4 + BridgeResistance))
                     Case 9, 18
-                        Sensitivity = Get_Sensitivity(DeviceHandle, 0)
+                        Sensitivity = Get_Sensitivity(DeviceHandle, ChannelNumber)
                         If Sensitivity = "Error" Then
                             Set_Bridge_Resistance = "Error"
                             Exit Function

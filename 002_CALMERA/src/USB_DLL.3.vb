@@ -41,17 +41,17 @@ Partial Public Class USB_DLL
                 Case 9
                     'Ethernet to RS422 Converter (Model No.:CPT0310)
 
-                    NumberOfActiveChannels = Get_Number_of_Active_Channels(DeviceHandle, 0)
+                    NumberOfActiveChannels = Get_Number_of_Active_Channels(DeviceHandle, ChannelNumber)
                     ' The other fields are read back first so that rewriting the whole byte keeps
                     ' their current values. Any read failure returns before anything is written.
                     If NumberOfActiveChannels = "Error" Then
                         Return "Error"
                     End If
-                    TypeOfCalibration = Get_Type_of_Calibration(DeviceHandle, 0)
+                    TypeOfCalibration = Get_Type_of_Calibration(DeviceHandle, ChannelNumber)
                     If TypeOfCalibration = "Error" Then
                         Return "Error"
                     End If
-                    ActivePageNumber = Get_Active_Page_Number(DeviceHandle, 0)
+                    ActivePageNumber = Get_Active_Page_Number(DeviceHandle, ChannelNumber)
                     If ActivePageNumber = "Error" Then
                         Return "Error"
                     End If
@@ -135,15 +135,15 @@ Partial Public Class USB_DLL
                 Case 9
                     'Ethernet to RS422 Converter (Model No.:CPT0310)
 
-                    CrossTalk = Get_CrossTalk(DeviceHandle, 0)
+                    CrossTalk = Get_CrossTalk(DeviceHandle, ChannelNumber)
                     If CrossTalk = "Error" Then
                         Return "Error"
                     End If
-                    TypeOfCalibration = Get_Type_of_Calibration(DeviceHandle, 0)
+                    TypeOfCalibration = Get_Type_of_Calibration(DeviceHandle, ChannelNumber)
                     If TypeOfCalibration = "Error" Then
                         Return "Error"
                     End If
-                    ActivePageNumber = Get_Active_Page_Number(DeviceHandle, 0)
+                    ActivePageNumber = Get_Active_Page_Number(DeviceHandle, ChannelNumber)
                     If ActivePageNumber = "Error" Then
                         Return "Error"
                     End If
@@ -219,15 +219,15 @@ Partial Public Class USB_DLL
                 Case 9
                     'Ethernet to RS422 Converter (Model No.:CPT0310)
 
-                    CrossTalk = Get_CrossTalk(DeviceHandle, 0)
+                    CrossTalk = Get_CrossTalk(DeviceHandle, ChannelNumber)
                     If CrossTalk = "Error" Then
                         Return "Error"
                     End If
-                    NumberOfActiveChannels = Get_Number_of_Active_Channels(DeviceHandle, 0)
+                    NumberOfActiveChannels = Get_Number_of_Active_Channels(DeviceHandle, ChannelNumber)
                     If NumberOfActiveChannels = "Error" Then
                         Return "Error"
                     End If
-                    ActivePageNumber = Get_Active_Page_Number(DeviceHandle, 0)
+                    ActivePageNumber = Get_Active_Page_Number(DeviceHandle, ChannelNumber)
                     If ActivePageNumber = "Error" Then
                         Return "Error"
                     End If
@@ -299,15 +299,15 @@ Partial Public Class USB_DLL
                 Case 9
                     'Ethernet to RS422 Converter (Model No.:CPT0310)
 
-                    CrossTalk = Get_CrossTalk(DeviceHandle, 0)
+                    CrossTalk = Get_CrossTalk(DeviceHandle, ChannelNumber)
                     If CrossTalk = "Error" Then
                         Return "Error"
                     End If
-                    NumberOfActiveChannels = Get_Number_of_Active_Channels(DeviceHandle, 0)
+                    NumberOfActiveChannels = Get_Number_of_Active_Channels(DeviceHandle, ChannelNumber)
                     If NumberOfActiveChannels = "Error" Then
                         Return "Error"
                     End If
-                    TypeOfCalibration = Get_Type_of_Calibration(DeviceHandle, 0)
+                    TypeOfCalibration = Get_Type_of_Calibration(DeviceHandle, ChannelNumber)
                     If TypeOfCalibration = "Error" Then
                         Return "Error"
                     End If

@@ -995,7 +995,7 @@ Partial Public Class USB_DLL
                 ' Boards 9 and 18 write the value through the per-channel register for
                 ' ChannelNumber.
                 Case 9, 18
-                    BridgeResistance = Get_Bridge_Resistance(DeviceHandle, 0)
+                    BridgeResistance = Get_Bridge_Resistance(DeviceHandle, ChannelNumber)
                     If BridgeResistance = "Error" Then
                         Set_Sensitivity = "Error"
                         Exit Function

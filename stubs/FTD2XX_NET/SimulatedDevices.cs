@@ -80,6 +80,7 @@ namespace FTD2XX_NET
         {
             switch (settings.TryGetValue("protocol", out var protocol) ? protocol.ToLowerInvariant() : string.Empty)
             {
+                case "gen0": return new Gen0Board(settings);
                 default: return new SimulatedDevice(settings);
             }
         }

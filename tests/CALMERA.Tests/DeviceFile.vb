@@ -11,4 +11,12 @@ Public Module DeviceFile
         Environment.SetEnvironmentVariable("FTD2XX_DEVICES", path)
     End Sub
 
+    ' Attaches one older board (protocol gen0) with the given keys and opens it.
+    Public Function Open(ByVal keys As String) As USB_DLL
+        Attach("[device]" & vbLf & "serial = GEN0" & vbLf & "protocol = gen0" & vbLf & keys)
+        Dim dll As New USB_DLL()
+        dll.Open_Device_Connection("GEN0")
+        Return dll
+    End Function
+
 End Module
