@@ -80,6 +80,7 @@ namespace FTD2XX_NET
         {
             switch (settings.TryGetValue("protocol", out var protocol) ? protocol.ToLowerInvariant() : string.Empty)
             {
+                case "qia": return new QiaInstrument(settings);
                 default: return new SimulatedDevice(settings);
             }
         }
