@@ -81,6 +81,7 @@ namespace FTD2XX_NET
             switch (settings.TryGetValue("protocol", out var protocol) ? protocol.ToLowerInvariant() : string.Empty)
             {
                 case "gen0": return new Gen0Board(settings);
+                case "qia": return new QiaInstrument(settings);
                 default: return new SimulatedDevice(settings);
             }
         }
