@@ -375,7 +375,7 @@ namespace ALDEVIA.Devices
         public void SetChannelXNumberLoadingPoints(int channelNumber, int value)
         {
             int translatedProfileNumber = GetProfileNumberForChannel(channelNumber);
-            DigitalAttributeBase.SetNumberOfLoadingPoints(translatedProfileNumber, value);
+            DigitalAttributeBase.SetNumberOfLoadingPoints(value, translatedProfileNumber);
         }
 
         public void SetChannelXLoadingPoint(int channelNumber, LoadingPoint loadingPoint)

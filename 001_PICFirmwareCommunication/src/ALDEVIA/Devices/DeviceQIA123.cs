@@ -146,7 +146,7 @@ namespace ALDEVIA.Devices
 
         public void SetProfileXNumberOfLoadingPoints(int profileNumber, int numberOfLoadingPoints)
         {
-            this.DigitalAttributeBase.SetNumberOfLoadingPoints(profileNumber, numberOfLoadingPoints);
+            this.DigitalAttributeBase.SetNumberOfLoadingPoints(numberOfLoadingPoints, profileNumber);
         }
 
         public IEnumerable<LoadingPoint> GetProfileXAllLoadingPointsForDirection(int profileNumber, CalibrationDirections direction)
@@ -289,7 +289,7 @@ namespace ALDEVIA.Devices
         public void SetChannelXNumberLoadingPoints(int channelNumber, int value)
         {
             var profileNumber = this.GetProfileNumberForChannel(channelNumber);
-            this.DigitalAttributeBase.SetNumberOfLoadingPoints(profileNumber, value);
+            this.DigitalAttributeBase.SetNumberOfLoadingPoints(value, profileNumber);
         }
 
         public void SetChannelXLoadingPoint(int channelNumber, LoadingPoint loadingPoint)

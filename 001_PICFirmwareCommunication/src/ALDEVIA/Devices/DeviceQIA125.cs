@@ -69,7 +69,7 @@ namespace ALDEVIA.Devices
         public void SetProfileXNumberOfLoadingPoints(int profileNumber, int numberOfLoadingPoints)
         {
             var channelNumber = this.TranslateChannelNumberToProfileNumber(profileNumber);
-            this._PCIDigitalAttributeService.SetNumberOfLoadingPoints(channelNumber, numberOfLoadingPoints);
+            this._PCIDigitalAttributeService.SetNumberOfLoadingPoints(numberOfLoadingPoints, channelNumber);
         }
 
         /// <summary>
@@ -192,7 +192,7 @@ namespace ALDEVIA.Devices
         public void SetChannelXNumberLoadingPoints(int channelNumber, int value)
         {
             var profileNumber = this.GetProfileNumberForChannel(channelNumber);
-            this._PCIDigitalAttributeService.SetNumberOfLoadingPoints(profileNumber, value);
+            this._PCIDigitalAttributeService.SetNumberOfLoadingPoints(value, profileNumber);
         }
 
         public LoadingPoint GetChannelXLoadingPoint(int channelNumber, int calibrationPoint, CalibrationDirections direction)

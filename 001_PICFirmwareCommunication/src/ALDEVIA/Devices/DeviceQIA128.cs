@@ -182,7 +182,7 @@ namespace ALDEVIA.Devices
         public void SetChannelXNumberLoadingPoints(int channelNumber, int value)
         {
             int profileNumber = GetProfileNumberForChannel(channelNumber);
-            DigitalAttributeBase.SetNumberOfLoadingPoints(profileNumber, value);
+            DigitalAttributeBase.SetNumberOfLoadingPoints(value, profileNumber);
         }
 
         /// <summary>
@@ -213,7 +213,7 @@ namespace ALDEVIA.Devices
 
         public void SetProfileXNumberOfLoadingPoints(int profileNumber, int numberOfLoadingPoints)
         {
-            DigitalAttributeBase.SetNumberOfLoadingPoints(profileNumber, numberOfLoadingPoints);
+            DigitalAttributeBase.SetNumberOfLoadingPoints(numberOfLoadingPoints, profileNumber);
         }
 
         public void SetProfileXSamplingRate(int profileNumber, string samplesPerSecond)

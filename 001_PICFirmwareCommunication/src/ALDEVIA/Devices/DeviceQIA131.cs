@@ -165,10 +165,6 @@ namespace ALDEVIA.Devices
             DigitalAttributeBase.SetLoadingPoint(loadingPoint, profileNumber);
         }
 
-        /// <summary>
-        /// Here the value comes before the profile number, which is the reverse of the order
-        /// DeviceQIA128 uses.
-        /// </summary>
         public void SetChannelXNumberLoadingPoints(int channelNumber, int value)
         {
             int profileNumber = GetProfileNumberForChannel(channelNumber);

@@ -171,7 +171,7 @@ namespace ALDEVIA.Devices
         public void SetChannelXNumberLoadingPoints(int channelNumber, int value)
         {
             int profileNumber = GetProfileNumberForChannel(channelNumber);
-            DigitalAttributeBase.SetNumberOfLoadingPoints(profileNumber, value);
+            DigitalAttributeBase.SetNumberOfLoadingPoints(value, profileNumber);
         }
 
         public void SetChannelXSamplingRate(int channelNumber, string samplesPerSecond)
@@ -205,7 +205,7 @@ namespace ALDEVIA.Devices
 
         public void SetProfileXNumberOfLoadingPoints(int profileNumber, int numberOfLoadingPoints)
         {
-            DigitalAttributeBase.SetNumberOfLoadingPoints(profileNumber,numberOfLoadingPoints);
+            DigitalAttributeBase.SetNumberOfLoadingPoints(numberOfLoadingPoints, profileNumber);
         }
 
         public void SetProfileXSamplingRate(int profileNumber, string samplesPerSecond)

@@ -273,7 +273,7 @@ namespace ALDEVIA.Devices
 
         internal void SetProfileXNumberOfLoadingPoints(int profileNumber, int numberOfLoadingPoints)
         {
-            DigitalAttributeBase.SetNumberOfLoadingPoints(profileNumber, numberOfLoadingPoints);
+            DigitalAttributeBase.SetNumberOfLoadingPoints(numberOfLoadingPoints, profileNumber);
             RaisePropertyChanged("DigitalCalibration");
         }
 
