@@ -310,6 +310,19 @@ namespace ALDEVIA.DeviceCommunication
         }
 
         /// <summary>
+        /// The command carries only the state byte, with no channel argument, so the state is the
+        /// device's.
+        /// </summary>
+        public void SetDeviceChannelState(int channelNumber, int state)
+        {
+            SetDeviceChannelState command = new SetDeviceChannelState();
+            LoggerDebug("SetDeviceChannelState", command);
+            command.SetPayloadValue(state);
+            commandExecutionService.OpenPort(_systemIndex);
+            commandExecutionService.ExecuteCommandWithTimeout(command, timeout: 50);
+        }
+
+        /// <summary>
         /// The shunt switch is addressed by profile, and the 50 ms write status is returned.
         /// </summary>
         public SetCommandResult SetDeviceChannelShuntSwitch(int profileNumber, int shuntSwitchValue)
@@ -351,6 +364,11 @@ namespace ALDEVIA.DeviceCommunication
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommand(command, out output);
             return ConversionUtility.SafeConvertLocalized<string>(output.ToString());
+        }
+
+        public string GetDeviceHardwareVersion()
+        {
+            return GetHardwareVersion();
         }
 
         /// <summary>
@@ -444,6 +462,14 @@ namespace ALDEVIA.DeviceCommunication
             return ConversionUtility.SafeConvertLocalized<uint>(output.ToString());
         }
 
+        /// <summary>
+        /// The channel's raw ADC conversion, as the normal data request returns it.
+        /// </summary>
+        public uint GetChannelConversionReading(int channelNumber)
+        {
+            return NormalDataRequest(channelNumber);
+        }
+
         public override void OpenPort()
         {
             commandExecutionService.OpenPort(_systemIndex);
@@ -472,6 +498,11 @@ namespace ALDEVIA.DeviceCommunication
             object output = null;
             commandExecutionService.ExecuteCommand(command, out output);
             return ConversionUtility.SafeConvertLocalized<bool>(output.ToString());
+        }
+
+        public bool TestSlaveActivityInquiry()
+        {
+            return SlaveActivityInquiry();
         }
 
 
@@ -529,6 +560,11 @@ namespace ALDEVIA.DeviceCommunication
             // The serial number write is given 100 ms, twice the usual limit.
             StatusCode commandSuccess = commandExecutionService.ExecuteCommandWithTimeout(command, timeout: 100);
             return ParseStatusCode(commandSuccess);
+        }
+
+        public void SetInstrumentSerialNumber(uint value)
+        {
+            SetDeviceSerialNumber(value);
         }
 
         /// <summary>
@@ -669,6 +705,14 @@ namespace ALDEVIA.DeviceCommunication
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommand(command, out result);
             return ConversionUtility.SafeConvertLocalized<uint>(result.ToString());
+        }
+
+        /// <summary>
+        /// The excitation current reading is the raw ADC count, here as a double.
+        /// </summary>
+        public double GetDeviceChannelExcitationCurrentADC(int channelNumber)
+        {
+            return GetDeviceChannelExcitationCurrent(channelNumber);
         }
 
         public int GetProfileXNumberOfLoadingPoints(int profile)
@@ -1164,6 +1208,38 @@ namespace ALDEVIA.DeviceCommunication
             commandExecutionService.ExecuteCommandWithTimeout(setDigitalCalibrationPoint, timeout: 50);
         }
 
+        /// <summary>
+        /// Writes only the ADC value of one point, leaving its load. Clockwise is the positive
+        /// direction, whose points keep their index; the others follow all clockwise points.
+        /// </summary>
+        public void UpdateDigitalCalibrationPointADCValue(int pointIndex, uint ADCValue, bool isClockwise, int numberOfLoadingPoints, int profile)
+        {
+            CalibrationDirections direction = isClockwise ? CalibrationDirections.Positive : CalibrationDirections.Negative;
+            SetProfileXAnalogToDigitalCalibrationValueAtPointX command = new SetProfileXAnalogToDigitalCalibrationValueAtPointX();
+            LoggerDebug("SetProfileXAnalogToDigitalCalibrationValueAtPointX", command);
+            command.Profile = (byte)profile;
+            command.Point = (byte)DetermineTrueLoadingPointNumber(pointIndex, direction, numberOfLoadingPoints);
+            command.SetPayloadValue(ADCValue);
+            commandExecutionService.OpenPort(_systemIndex);
+            commandExecutionService.ExecuteCommandWithTimeout(command, timeout: 50);
+        }
+
+        /// <summary>
+        /// Writes only the load of one point, leaving its ADC value; the point is placed as in
+        /// UpdateDigitalCalibrationPointADCValue.
+        /// </summary>
+        public void UpdateDigitalCalibrationLoadValue(int pointIndex, float loadValue, bool isClockwise, int numberOfLoadingPoints, int profile)
+        {
+            CalibrationDirections direction = isClockwise ? CalibrationDirections.Positive : CalibrationDirections.Negative;
+            SetProfileXPhysicallyAppliedLoadAtPointX command = new SetProfileXPhysicallyAppliedLoadAtPointX();
+            LoggerDebug("SetProfileXPhysicallyAppliedLoadAtPointX", command);
+            command.Profile = (byte)profile;
+            command.Point = (byte)DetermineTrueLoadingPointNumber(pointIndex, direction, numberOfLoadingPoints);
+            command.SetPayloadValue(loadValue);
+            commandExecutionService.OpenPort(_systemIndex);
+            commandExecutionService.ExecuteCommandWithTimeout(command, timeout: 50);
+        }
+
         public int GetProfileXProfileNumber(int profile)
         {
             GetProfileXProfileNumber command = new GetProfileXProfileNumber();
@@ -1242,6 +1318,38 @@ namespace ALDEVIA.DeviceCommunication
         }
 
         /// <summary>
+        /// The gain is placed in the DAC table as the calibration values are.
+        /// </summary>
+        public void SetProfileXDigitalToAnalogGainValueAtPointX(float gain, int loadingPoint, int profile, int direction, int numberOfLoadingPoints)
+        {
+            SetProfileXDigitalToAnalogGainValueAtPointX command = new SetProfileXDigitalToAnalogGainValueAtPointX();
+            command.Point = (byte)DetermineTrueDACLoadingPointNumber(loadingPoint, (CalibrationDirections)direction, numberOfLoadingPoints);
+            command.Profile = (byte)profile;
+            command.SetPayloadValue(gain);
+            commandExecutionService.OpenPort(_systemIndex);
+            commandExecutionService.ExecuteCommandWithTimeout(command, timeout: 50);
+        }
+
+        public float GetProfileXDigitalToAnalogOffsetValue(int profile)
+        {
+            GetProfileXDigitalToAnalogOffsetValue command = new GetProfileXDigitalToAnalogOffsetValue();
+            command.Profile = (byte)profile;
+            object output = null;
+            commandExecutionService.OpenPort(_systemIndex);
+            commandExecutionService.ExecuteCommand(command, out output);
+            return ConversionUtility.SafeConvertLocalized<float>(output.ToString());
+        }
+
+        public void SetProfileXDigitalToAnalogOffsetValue(int profile, int offset)
+        {
+            SetProfileXDigitalToAnalogOffsetValue command = new SetProfileXDigitalToAnalogOffsetValue();
+            command.Profile = (byte)profile;
+            command.SetPayloadValue(offset);
+            commandExecutionService.OpenPort(_systemIndex);
+            commandExecutionService.ExecuteCommandWithTimeout(command, timeout: 50);
+        }
+
+        /// <summary>
         /// The direction is boxed and converted with Convert.ToByte, so an enum, int or byte is
         /// accepted. A value outside 0..255 throws.
         /// </summary>
@@ -1274,6 +1382,15 @@ namespace ALDEVIA.DeviceCommunication
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommand(command, out output);
             return ConversionUtility.SafeConvertLocalized<int>(output.ToString());
+        }
+
+        public float GetDeviceOutputSwitch()
+        {
+            GetDeviceOutputSwitch command = new GetDeviceOutputSwitch();
+            object output = null;
+            commandExecutionService.OpenPort(_systemIndex);
+            commandExecutionService.ExecuteCommand(command, out output);
+            return ConversionUtility.SafeConvertLocalized<float>(output.ToString());
         }
 
         public void SetDACMaxVoltage(int doEnable)
@@ -1314,6 +1431,13 @@ namespace ALDEVIA.DeviceCommunication
             command.SetPayloadValue(profileNumber);
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommandWithTimeout(command, timeout: 50);
+        }
+
+        /// <summary>
+        /// Every command names its profile, so there is no current profile to select.
+        /// </summary>
+        internal override void SetCurrentProfileNumber(int profileNumber)
+        {
         }
 
         public override System.Collections.Generic.List<int> GetAvailableBaudRates()
@@ -1422,6 +1546,27 @@ namespace ALDEVIA.DeviceCommunication
             StopStreaming command = new StopStreaming();
             commandExecutionService.OpenPort(_systemIndex);
             return commandExecutionService.ExecuteCommandReturnRawByteValues(command);
+        }
+
+        /// <summary>
+        /// A non-zero state starts the stream, which answers with data instead of an
+        /// acknowledgement, so it is sent without a read, as RunPreStreamingOperations does. A stop
+        /// is read back raw, as in RunPostStreamingOperations, because stream data can still be in
+        /// flight.
+        /// </summary>
+        public void SetSystemStreamState(int state)
+        {
+            SetSystemStreamState command = new SetSystemStreamState();
+            command.SetPayloadValue(state);
+            commandExecutionService.OpenPort(_systemIndex);
+            if (state != 0)
+            {
+                commandExecutionService.ExecuteCommandNoRead(command);
+            }
+            else
+            {
+                commandExecutionService.ExecuteCommandReturnRawByteValues(command);
+            }
         }
 
         public void SetProfileXDirectionXType(int profile, CalibrationDirections direction, int typeKey)
@@ -1837,6 +1982,16 @@ namespace ALDEVIA.DeviceCommunication
             command.SetPayloadValue(state);
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommand(command);
+        }
+
+        public void StartLinearization(int profile)
+        {
+            SetProfileXLinearizationState(profile, 1);
+        }
+
+        public void StopLinearization(int profile)
+        {
+            SetProfileXLinearizationState(profile, 0);
         }
 
         public void SetDeviceTareValue(int channelNumber, uint tareValue)

@@ -3,6 +3,7 @@ using ALDEVIA.LookUpTables;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Threading.Tasks;
 namespace ALDEVIA.Devices
 {
     /// <summary>
@@ -38,6 +39,21 @@ namespace ALDEVIA.Devices
         }
         private IDigitalCharacteristicImplementer DigitalAttributeBase { get; set; }
         private IAnalogCharacteristicImplementer AnalogAttributeBase { get; set; }
+
+        /// <summary>
+        /// Setting this switches the conversion service of the digital implementer, so later
+        /// readings use the new mode.
+        /// </summary>
+        public bool UseLinearization
+        {
+            get { return _useLinearization; }
+            set
+            {
+                _useLinearization = value;
+                DigitalAttributeBase.UpdateConversionService(_useLinearization);
+            }
+        }
+        private bool _useLinearization;
 
         /// <summary>
         /// The setter sends the value to the device before updating the cached field, so if the
@@ -412,6 +428,24 @@ namespace ALDEVIA.Devices
             {
                 this.streamDataConverter = new SingleADCStreamDataConverter(profileModel.ADCConversionService, 4, true);
             }
+        }
+
+        /// <summary>
+        /// The same converter set-up as PreStreamingOperations, made before the device is switched
+        /// to streaming without blocking the caller.
+        /// </summary>
+        public async Task PreStreamingOperationsAsync(object[] args = null)
+        {
+            var profileModel = this.GetProfileCalibrationModel<ProfileCalibrationModel>(0) as ISupportDigitalProfileCalibrationModel;
+            if (profileModel.SamplingRate == this.GetChannelXSamplingRatePossibleValues(0).Last())
+            {
+                this.streamDataConverter = new USB225MaxSPSStreamDataConverter(profileModel.ADCConversionService, 3, true);
+            }
+            else
+            {
+                this.streamDataConverter = new SingleADCStreamDataConverter(profileModel.ADCConversionService, 4, true);
+            }
+            await (DCI as IFirmwareVersion2CommunicationInterface).RunPreStreamingOperationsAsync();
         }
 
         public object GetStreamingData(object[] args = null)

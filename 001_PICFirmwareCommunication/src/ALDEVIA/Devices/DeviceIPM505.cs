@@ -3,6 +3,7 @@ using ALDEVIA.LookUpTables;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Threading.Tasks;
 
 namespace ALDEVIA.Devices
 {
@@ -29,6 +30,22 @@ namespace ALDEVIA.Devices
         private ISupportCurrentInputCharacteristicImplementer SupportCurrentInput { get; set; }
         private ISupportDACOutputRangeCharacteristicImplementer SupportDACOutputRange { get; set; }
         private ISupportDACCalibrationCharacteristicImplementer SupportDACCalibration { get; set; }
+
+        /// <summary>
+        /// Setting this switches the conversion service of the digital implementer, so later
+        /// readings use the new mode.
+        /// </summary>
+        public bool UseLinearization
+        {
+            get { return _useLinearization; }
+            set
+            {
+                _useLinearization = value;
+                DigitalAttributeBase.UpdateConversionService(_useLinearization);
+            }
+        }
+        private bool _useLinearization;
+
         /// <summary>
         /// Lookup tables that map device keys to display strings. They are public and settable, so
         /// a replacement table changes what every getter and setter here accepts and returns.
@@ -406,6 +423,24 @@ namespace ALDEVIA.Devices
             {
                 streamDataConverter = new SingleADCStreamDataConverter(channel1RangeFaultFaultModelT.ADCConversionService, 4, true);
             }
+        }
+
+        /// <summary>
+        /// The same converter set-up as PreStreamingOperations, made before the device is switched
+        /// to streaming without blocking the caller.
+        /// </summary>
+        public async Task PreStreamingOperationsAsync(object[] args = null)
+        {
+            var channel1RangeFaultFaultModelT = ((ISupportDigitalProfileCalibrationModel)GetProfileCalibrationModel<ProfileCalibrationModel>(0));
+            if (channel1RangeFaultFaultModelT.SamplingRate == GetChannelXSamplingRatePossibleValues(0).Last())
+            {
+                streamDataConverter = new USB225MaxSPSStreamDataConverter(channel1RangeFaultFaultModelT.ADCConversionService, 3, true);
+            }
+            else
+            {
+                streamDataConverter = new SingleADCStreamDataConverter(channel1RangeFaultFaultModelT.ADCConversionService, 4, true);
+            }
+            await ((IFirmwareVersion2CommunicationInterface)DCI).RunPreStreamingOperationsAsync();
         }
 
         public object GetStreamingData(object[] args = null)

@@ -17,6 +17,21 @@ namespace ALDEVIA.Devices
         private ITemperatureCharacteristicImplementer Temperature { get; set; }
         private ISupportSensorHealthCharacteristicImplementer SensorHealth { get; set; }
 
+        /// <summary>
+        /// Setting this switches the conversion service of the digital implementer, so later
+        /// readings use the new mode.
+        /// </summary>
+        public bool UseLinearization
+        {
+            get { return _useLinearization; }
+            set
+            {
+                _useLinearization = value;
+                this._PCIDigitalAttributeService.UpdateConversionService(_useLinearization);
+            }
+        }
+        private bool _useLinearization;
+
         public event EventHandler SamplingRateChanged;
 
         /// <summary>

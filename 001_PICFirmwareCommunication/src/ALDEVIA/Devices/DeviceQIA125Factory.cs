@@ -43,6 +43,16 @@ namespace ALDEVIA.Devices
         {
             return new Gen1TemperatureImplementer(dci, profileCalibrationModels);
         }
+
+        /// <summary>
+        /// Always throws NotSupportedException, as on the other models that list
+        /// ICreateCurrentInputImplementer.
+        /// </summary>
+        public ICurrentInputCharacteristicImplementer CreateCurrentInputCharacteristicImplementer(ProfileCalibrationModel[] profileCalibrationModels)
+        {
+            throw new System.NotSupportedException();
+        }
+
         public ISupportSensorHealthCharacteristicImplementer CreateSupportSensorHealthCharacteristicImplementer(ProfileCalibrationModel[] profileCalibrationModels)
         {
             return new Gen1SupportSensorHealthImplementer(dci, profileCalibrationModels);

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Threading.Tasks;
 using ALDEVIA.DeviceCommunication;
 
 namespace ALDEVIA.Devices
@@ -15,6 +16,22 @@ namespace ALDEVIA.Devices
         Gen1BaseStreamDataConverter streamDataConverter;
         private IDigitalCharacteristicImplementer DigitalAttributeBase { get; set; }
         private ISupportStreamingCharacteristicImplementor SupportStreaming { get; set; }
+        private IAnalogCharacteristicImplementer AnalogAttributeBase { get; set; }
+
+        /// <summary>
+        /// Setting this switches the conversion service of the digital implementer, so later
+        /// readings use the new mode.
+        /// </summary>
+        public bool UseLinearization
+        {
+            get { return _useLinearization; }
+            set
+            {
+                _useLinearization = value;
+                DigitalAttributeBase.UpdateConversionService(_useLinearization);
+            }
+        }
+        private bool _useLinearization;
 
         internal DeviceQIA131(DeviceFactory factory, string serialNumber, string modelNumber) : base(factory, serialNumber, modelNumber)
         {
@@ -22,6 +39,7 @@ namespace ALDEVIA.Devices
             // throw NullReferenceException.
             DigitalAttributeBase = (factory as DeviceQIA131Factory).CreateDigitalCharacteristicImplementer(ProfileCalibrationModels);
             SupportStreaming = (factory as DeviceQIA131Factory).CreateSupportStreamingCharacteristicImplementer(ProfileCalibrationModels);
+            AnalogAttributeBase = (factory as DeviceQIA131Factory).CreateAnalogCharacteristicImplementer(ProfileCalibrationModels);
         }
 
         /// <summary>
@@ -159,6 +177,11 @@ namespace ALDEVIA.Devices
             (DCI as IFirmwareVersion2CommunicationInterface).RunPreStreamingOperations();
         }
 
+        public async Task PreStreamingOperationsAsync(object[] args = null)
+        {
+            await (DCI as IFirmwareVersion2CommunicationInterface).RunPreStreamingOperationsAsync();
+        }
+
         public void SetChannelXLoadingPoint(int channelNumber, LoadingPoint loadingPoint)
         {
             int profileNumber = GetProfileNumberForChannel(channelNumber);
@@ -235,6 +258,44 @@ namespace ALDEVIA.Devices
             remainingStreamData = temp == null ? new byte[0] : temp;
 
             streamDataConverter = null;
+        }
+
+        public uint GetProfileXDirectionXOffset(int profileNumber, CalibrationDirections direction)
+        {
+            return AnalogAttributeBase.GetProfileXDirectionXOffset(profileNumber, direction);
+        }
+
+        public uint GetChannelXDirectionXOffset(int channelNumber, CalibrationDirections direction)
+        {
+            int profileNumber = GetProfileNumberForChannel(channelNumber);
+            return AnalogAttributeBase.GetProfileXDirectionXOffset(profileNumber, direction);
+        }
+
+        public uint GetProfileXDirectionXSpan(int profileNumber, CalibrationDirections direction)
+        {
+            return AnalogAttributeBase.GetProfileXDirectionXSpan(profileNumber, direction);
+        }
+
+        public uint GetChannelXDirectionXSpan(int channelNumber, CalibrationDirections direction)
+        {
+            int profileNumber = GetProfileNumberForChannel(channelNumber);
+            return AnalogAttributeBase.GetProfileXDirectionXSpan(profileNumber, direction);
+        }
+
+        public void SetProfileXDirectionXOffset(int profileNumber, CalibrationDirections direction, uint offset)
+        {
+            AnalogAttributeBase.SetProfileXDirectionXOffset(profileNumber, direction, offset);
+        }
+
+        public void SetProfileXDirectionXSpan(int profileNumber, CalibrationDirections direction, uint span)
+        {
+            AnalogAttributeBase.SetProfileXDirectionXSpan(profileNumber, direction, span);
+        }
+
+        public void SetChannelXDirectionXSpan(int channelNumber, CalibrationDirections directions, uint span)
+        {
+            int profileNumber = GetProfileNumberForChannel(channelNumber);
+            AnalogAttributeBase.SetProfileXDirectionXSpan(profileNumber, directions, span);
         }
 
         /// <summary>

@@ -4,15 +4,20 @@ using ALDEVIA.LookUpTables;
 namespace ALDEVIA.Devices
 {
     /// <summary>
-    /// Factory for the QIA131. It covers digital reading and streaming only.
+    /// Factory for the QIA131. It covers digital reading, analog offset and span, and streaming.
     /// </summary>
-    internal class DeviceQIA131Factory : DeviceFactory, ICreateDigitalCharacteristicImplementer
+    internal class DeviceQIA131Factory : DeviceFactory, ICreateDigitalCharacteristicImplementer, ICreateAnalogCharacteristicImplementer
     {
         internal DeviceQIA131Factory(DeviceCommunicationInterface dci) : base(dci) { }
 
         public IDigitalCharacteristicImplementer CreateDigitalCharacteristicImplementer(ProfileCalibrationModel[] profileCalibrationModels)
         {
             return new Gen1DigitalCharacteristicImplementer(dci, profileCalibrationModels);
+        }
+
+        public IAnalogCharacteristicImplementer CreateAnalogCharacteristicImplementer(ProfileCalibrationModel[] profileCalibrationModels)
+        {
+            return new Gen1AnalogCharacteristicImplementer(dci, profileCalibrationModels);
         }
 
         public ISupportStreamingCharacteristicImplementor CreateSupportStreamingCharacteristicImplementer(ProfileCalibrationModel[] profileCalibrationModels)

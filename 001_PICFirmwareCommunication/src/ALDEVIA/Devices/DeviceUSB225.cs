@@ -459,6 +459,14 @@ namespace ALDEVIA.Devices
             return SupportTEDS.GetTEDSTemplate();
         }
 
+        /// <summary>
+        /// Has the device load the connected TEDS into the channel and returns the device's status.
+        /// </summary>
+        public int SetDeviceChannelLoadTeds(int channelNumber)
+        {
+            return ((IFirmwareVersion2CommunicationInterface)DCI).SetDeviceChannelLoadTeds(channelNumber);
+        }
+
         public byte[] GetTEDSLaser()
         {
             return SupportTEDS.GetTEDSLaser();
