@@ -28,6 +28,9 @@ namespace ALDEVIA.DeviceCommunication
         private int _outputEnabledRegister = -1;
         public int retryCounter { get; set; } = 5;
 
+        private global::PICFirmwareCommunication.SerialCommunicationMedium.FTDISerialCommunication
+            commandExecutionService = new global::PICFirmwareCommunication.SerialCommunicationMedium.FTDISerialCommunication();
+
         internal Gen0IHHDeviceCommunicationInterface(int systemIndex, int baudRate) : base(systemIndex, baudRate)
         {
 
@@ -162,7 +165,9 @@ namespace ALDEVIA.DeviceCommunication
         public override int GetProfileXSamplingRate(int sensorOutputNumber)
         {
             OpenPort();
-            return Int32.Parse(dll.Read_Channel_Register(_deviceHandle, (byte)sensorOutputNumber, (byte)AdditionalEEPromAddressLUT.SampleRateGain));
+            // The register holds the gain in bits 4 to 6 as well, so only the low four bits are
+            // the sampling rate.
+            return Int32.Parse(dll.Read_Channel_Register(_deviceHandle, (byte)sensorOutputNumber, (byte)AdditionalEEPromAddressLUT.SampleRateGain)) & 0x0F;
         }
 
         public int GetInternalRegisterValue(int register)
@@ -529,6 +534,175 @@ namespace ALDEVIA.DeviceCommunication
         {
             // The casts keep only the low 8 bits, so each argument must be in 0–255.
             dll.Set_Calibration_Register(_deviceHandle, 12, (byte)highByte, (byte)lowByte, 0);
+        }
+
+        public override string GetComPort()
+        {
+            return commandExecutionService.GetComPort(this.SystemIndex);
+        }
+
+        /// <summary>
+        /// The instrument serial number belongs to the USB chip, which the board packets cannot
+        /// write, so nothing is sent.
+        /// </summary>
+        public override void SetInstrumentSerialNumber(string serialNumber)
+        {
+        }
+
+        /// <summary>
+        /// The DLL's getter turns the handheld board types away, so the three bytes are read from
+        /// the channel registers the setter fills: high byte at 0x68, then 0x67 and 0x66.
+        /// </summary>
+        public override uint GetProfileXSensorSerialNumber(int profileNumber)
+        {
+            OpenPort();
+            uint serialNumber = 0;
+            foreach (byte address in new byte[] { 0x68, 0x67, 0x66 })
+            {
+                serialNumber = serialNumber * 256 + uint.Parse(dll.Read_Channel_Register(_deviceHandle, (byte)profileNumber, address));
+            }
+            return serialNumber;
+        }
+
+        public override void SetProfileXSensorSerialNumber(int profileNumber, uint serialNumber)
+        {
+            OpenPort();
+            dll.Set_Sensor_Identification_Number(_deviceHandle, (int)serialNumber, (byte)profileNumber);
+        }
+
+        /// <summary>
+        /// The gain is read first and sent back in the upper bits, so changing the rate keeps it.
+        /// </summary>
+        public override void SetProfileXSamplingRate(int profileNumber, int adcConfiguration)
+        {
+            OpenPort();
+            dll.Set_ADC_Configuration2(_deviceHandle, (GetProfileXGain(profileNumber) << 4) + adcConfiguration, (byte)profileNumber);
+        }
+
+        public int GetProfileXGain(int proifle)
+        {
+            OpenPort();
+            int value = 0;
+            int.TryParse(dll.Read_Channel_Register(_deviceHandle, (byte)proifle, (byte)AdditionalEEPromAddressLUT.SampleRateGain), out value);
+            // Bits 4 to 6 hold the gain, for example 0x35 gives 3.
+            return (value & 0x70) >> 4;
+        }
+
+        public void SetProfileXGain(int profile, int value)
+        {
+            OpenPort();
+            dll.Set_ADC_Configuration2(_deviceHandle, (value << 4) + GetProfileXSamplingRate(profile), (byte)profile);
+        }
+
+        /// <summary>
+        /// The DLL's getter turns the handheld board types away, so the memory register it reads
+        /// (0x23) is read directly. -1 when the board gives no number.
+        /// </summary>
+        public int GetAverageSetting(int profileNumber)
+        {
+            OpenPort();
+            int value;
+            if (!int.TryParse(dll.Read_Memory_Register(_deviceHandle, 0x23), out value)) return -1;
+            return value;
+        }
+
+        public void SetAverageSetting(int sensorOutputNumber, int averageSetting)
+        {
+            OpenPort();
+            dll.Set_Average_Setting(_deviceHandle, averageSetting, (byte)sensorOutputNumber);
+        }
+
+        public IList<uint> GetLoadingPointsDirectionX(int sensorOutputNumber, int direction)
+        {
+            OpenPort();
+            List<uint> loadingPoints = new List<uint>();
+            for (int pointIndex = 0; pointIndex < GetProfileXNumberOfLoadingPoints(sensorOutputNumber); pointIndex++)
+            {
+                loadingPoints.Add(GetProfileXDirectionXLoadingPointX(sensorOutputNumber, direction, pointIndex).ADCValue);
+            }
+            return loadingPoints;
+        }
+
+        public IList<float> GetLoadOfLoadingPointsDirectionX(int sensorOutputNumber, int direction)
+        {
+            OpenPort();
+            List<float> loads = new List<float>();
+            for (int pointIndex = 0; pointIndex < GetProfileXNumberOfLoadingPoints(sensorOutputNumber); pointIndex++)
+            {
+                loads.Add(GetProfileXDirectionXLoadingPointX(sensorOutputNumber, direction, pointIndex).Load);
+            }
+            return loads;
+        }
+
+        public float GetOffsetLoadDirectionX(int sensorOutputNumber, int direction)
+        {
+            OpenPort();
+            return GetProfileXDirectionXLoadingPointX(sensorOutputNumber, direction, 0).Load;
+        }
+
+        /// <summary>
+        /// The load is sent as an integer scaled by the decimal count the board keeps in the upper
+        /// 16 bits of register 6, for example 12.5 with 3 decimals is sent as 12500.
+        /// </summary>
+        public void SetLoadOfLoadingPoint(int sensorOutputNumber, int loadingPoint, float loadValue)
+        {
+            OpenPort();
+            int decimalCount = int.Parse(dll.Get_Internal_Register(_deviceHandle, 6)) / 65536;
+            int value = (int)Math.Round(loadValue * Math.Pow(10, decimalCount));
+            dll.Set_Load_of_Loading_Point(_deviceHandle, loadingPoint, value, (byte)sensorOutputNumber);
+        }
+
+        public void SetProfileXLoadingPointValue(int profileNumber, int loadingPoint, uint value)
+        {
+            OpenPort();
+            dll.Set_Zero_Correction(_deviceHandle, loadingPoint, (int)value, (byte)profileNumber, 0);
+        }
+
+        public void SetProfileXNumberOfLoadingPoints(int profileNumber, int numberOfLoadingPoints)
+        {
+            OpenPort();
+            // Stored minus one, as on the USB boards.
+            dll.Set_Number_of_Loading_Points(_deviceHandle, numberOfLoadingPoints - 1, (byte)profileNumber);
+        }
+
+        public void SetProfileXUnitOfMeasure(int profileNumber, UnitsOfMeasure unitOfMeasure)
+        {
+            OpenPort();
+            dll.Set_Unit_Code(_deviceHandle, (int)unitOfMeasure, (byte)profileNumber);
+        }
+
+        public void SetSensorConfiguration(int sensorOutputNumber, int sensorConfiguration)
+        {
+            OpenPort();
+            dll.Set_Sensor_Configuration(_deviceHandle, sensorConfiguration, (byte)sensorOutputNumber);
+        }
+
+        public void SetLoadSwitch(int sensorOutputNumber, int simulatedLoad)
+        {
+            OpenPort();
+            dll.Set_Load_Switch(_deviceHandle, simulatedLoad, (byte)sensorOutputNumber);
+        }
+
+        private string SamplingRateForStream { get; set; }
+
+        private string FirmwareVersionForStream { get; set; }
+
+        /// <summary>
+        /// Sampling rate and firmware version are read once here, so the streaming calls stay
+        /// short.
+        /// </summary>
+        public void PreStreamingLogic(int profile)
+        {
+            SamplingRateForStream = GetProfileXSamplingRate(profile).ToString();
+            FirmwareVersionForStream = GetFirmwareVersion();
+        }
+
+        /// <summary>
+        /// CachedBoardType is set by GetBoardType, which creating the device runs.
+        /// </summary>
+        public object GetStreamingDataForProfileX(int profile)
+        {
+            return dll.Fast_Data_Request(_deviceHandle, (byte)0, (byte)0, CachedBoardType, SamplingRateForStream, FirmwareVersionForStream, (byte)profile);
         }
     }
 }

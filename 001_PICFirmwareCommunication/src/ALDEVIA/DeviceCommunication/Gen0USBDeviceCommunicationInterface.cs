@@ -1199,11 +1199,6 @@ namespace ALDEVIA.DeviceCommunication
             return new byte[] { dll.DataLowByte, dll.DataHighByte };
         }
 
-        public void SetProfileXEEPromBackupPage(int proifle, int backupPage)
-        {
-            dll.Create_Back_Up((IntPtr)_deviceHandle, proifle, backupPage);
-        }
-
         /// <summary>
         /// Gets the number of directions for profile x
         /// </summary>

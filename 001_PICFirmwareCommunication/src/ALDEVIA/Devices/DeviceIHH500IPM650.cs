@@ -41,6 +41,20 @@ namespace ALDEVIA.Devices
             get { return IHHIPMdci.GetRPM(); }
         }
 
+        public string Power
+        {
+            // Power is not measured, so it always reports "0", as on the USB520.
+            get { return (0).ToString(); }
+        }
+
+        /// <summary>
+        /// Decimal points are limited to five, as on the USB devices.
+        /// </summary>
+        public override int PossileAmountOfDecimalPoints
+        {
+            get { return 5; }
+        }
+
         /// <summary>
         /// Writes are ignored unless rotation values are available. Nothing in this class ever sets
         /// RotationValuesAreAvailable, so it stays false and the value never changes.

@@ -1,7 +1,10 @@
 using ALDEVIA.DeviceCommunication;
 using ALDEVIA.Devices.DeviceCharacteristicsInterfaces;
 using ALDEVIA.LookUpTables;
+using System;
 using System.Collections.Generic;
+using System.Text;
+using System.Threading.Tasks;
 
 namespace ALDEVIA.Devices
 {
@@ -60,8 +63,32 @@ namespace ALDEVIA.Devices
             return ((IGen0USBDeviceCommunicationInterface)DCI).GetStreamingDataForProfileX(0);
         }
 
+        public Task PreStreamingOperationsAsync(object[] args = null)
+        {
+            return Task.Run(() => PreStreamingOperations(args));
+        }
+
+        /// <summary>
+        /// Converts one fast data request through the profile 0 converter.
+        /// </summary>
+        public StreamDataPoint[] GetStreamingDataConverted(object[] args = null)
+        {
+            var rawData = Encoding.ASCII.GetBytes((string)GetStreamingData(args));
+            return GetStreamDataConverter(null, null)
+                .RunDataCollectionParsingLogic(new List<Tuple<string, byte[]>>() { new Tuple<string, byte[]>(DateTime.Now.ToString(), rawData) })
+                .ToArray();
+        }
+
         public void PostStreamingOperations(object[] arg = null)
         {
+        }
+
+        /// <summary>
+        /// Each fast data request returns all its samples, so nothing is left over.
+        /// </summary>
+        public void PostStreamingOperations(ref byte[] remainingStreamData)
+        {
+            remainingStreamData = new byte[0];
         }
 
         public SetCommandResult SetDecimalPoint(int profileNumber, int decimalPoint)

@@ -20,5 +20,14 @@ namespace ALDEVIA.Devices
             gen0Dci.SetProfileXEEPromBackupPage(profileNumber, keyToWrite);
 
         }
+
+        /// <summary>
+        /// The page number, not its display value.
+        /// </summary>
+        public int GetProfileXEEPROMBackupPage(int profileNumber)
+        {
+            var gen0Dci = DCI as IGen0DeviceCommunicationInterface;
+            return gen0Dci.GetProfileXEEPromBackupPage(profileNumber);
+        }
     }
 }

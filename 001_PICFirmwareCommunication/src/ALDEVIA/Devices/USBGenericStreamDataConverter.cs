@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Text;
 using System.Threading;
 using Newtonsoft.Json;
 
@@ -55,6 +56,47 @@ private NonLinearizationConversion adcConverter;
                 }
             }
             
+        }
+
+        /// <summary>
+        /// Reads the converted file written by RunFileParsingLogic, one JSON point per line.
+        /// </summary>
+        public override List<StreamDataPoint> ConvertDataFile()
+        {
+            List<StreamDataPoint> points = new List<StreamDataPoint>();
+            using (StreamReader sr = new StreamReader(ConvertedDataPath))
+            {
+                while (!sr.EndOfStream)
+                {
+                    points.Add(JsonConvert.DeserializeObject<StreamDataPoint>(sr.ReadLine()));
+                }
+            }
+            return points;
+        }
+
+        /// <summary>
+        /// Each capture holds the text of a fast data request, the fields after the '#' of a file
+        /// line. Fields come in groups of eight as in the file, so packetSize and isEncoder do not
+        /// apply.
+        /// </summary>
+        public override List<StreamDataPoint> RunDataCollectionParsingLogic(List<Tuple<string, byte[]>> data, int packetSize, bool isEncoder)
+        {
+            List<StreamDataPoint> points = new List<StreamDataPoint>();
+            foreach (var capture in data)
+            {
+                var content = Encoding.ASCII.GetString(capture.Item2).Split(new char[] {','});
+                for (int i = 0; i < content.Length - 1; i += 8)
+                {
+                    StreamDataPoint batchPoint = new StreamDataPoint();
+                    batchPoint.SampleNumber = int.Parse(content[i]);
+                    batchPoint.ADCValue = uint.Parse(content[i + 2]);
+                    batchPoint.TimeStamp = content[i + 6];
+                    batchPoint.ChannelNumber = ChannelNumber.ToString();
+                    batchPoint.ConvertedValue = this.adcConverter.ConvertADC(batchPoint.ADCValue).ToString();
+                    points.Add(batchPoint);
+                }
+            }
+            return points;
         }
     }
 }
