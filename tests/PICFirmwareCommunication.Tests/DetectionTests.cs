@@ -1,0 +1,52 @@
+using System;
+using System.Linq;
+using ALDEVIA.Devices;
+using Xunit;
+
+namespace PICFirmwareCommunication.Tests
+{
+    public class DetectionTests
+    {
+        internal const string USB225 = @"[device]
+serial = FT1
+description = USB225 FT230X
+protocol = qia
+model = USB225
+item number = FSH03633
+instrument serial = 1001
+01 0a 01 = 02
+";
+        internal const string QTA144 = @"[device]
+serial = FT2
+description = QTA144 FT230X
+protocol = qia
+model = QTA144
+instrument serial = 2002
+";
+
+        [Fact]
+        public void DetectsEachModelAsItsDeviceClassAndDisconnects()
+        {
+            DeviceFile.Attach(USB225 + QTA144);
+            var repository = new DeviceRepository();
+
+            var devices = repository.DetectDevices();
+
+            Assert.Collection(devices,
+                d => Assert.IsType<DeviceUSB225>(d),
+                d => Assert.IsType<DeviceQTA144>(d));
+            repository.DisconnectDevice("QTA144", "2002");
+            Assert.Equal(new[] { "1001" }, repository.Devices.Select(d => d.GetInstrumentSerialNumber()));
+            repository.DisconnectAllDevices();
+            Assert.Empty(repository.Devices);
+        }
+
+        [Fact]
+        public void FindsNothingWithoutADeviceFile()
+        {
+            Environment.SetEnvironmentVariable("FTD2XX_DEVICES", null);
+
+            Assert.Empty(new DeviceRepository().DetectDevices());
+        }
+    }
+}
