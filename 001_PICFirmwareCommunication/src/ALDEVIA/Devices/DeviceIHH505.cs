@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using ALDEVIA.DeviceCommunication;
 using ALDEVIA.Devices.Factories.Gen1Factories;
+using ALDEVIA.EventArgExtensions;
+using ALDEVIA.Models.DataLogging;
 
 namespace ALDEVIA.Devices
 {
@@ -19,6 +21,11 @@ namespace ALDEVIA.Devices
         public event EventHandler SamplingRateChanged;
 
         /// <summary>
+        /// Progress of DownloadLog, raised once per read of the device's buffer.
+        /// </summary>
+        public event EventHandler<LogDownloadUpdateEventArgs> LogDownloadUpdate;
+
+        /// <summary>
         /// The factory must be the Gen1 DeviceIHH505Factory, or the cast throws.
         /// </summary>
         internal DeviceIHH505(DeviceFactory factory, string serialNumber, string modelNumber) : base(factory, serialNumber, modelNumber)
@@ -26,6 +33,7 @@ namespace ALDEVIA.Devices
             var typedFactory = (DeviceIHH505Factory)factory;
             DigitalAttributeBase = typedFactory.CreateDigitalCharacteristicImplementer(ProfileCalibrationModels);
             AnalogAttributeBase = typedFactory.CreateAnalogCharacteristicImplementer(ProfileCalibrationModels);
+            ((IFirmwareVersion2CommunicationInterface)DCI).LogDownloadUpdate += (sender, e) => LogDownloadUpdate?.Invoke(this, e);
         }
 
         /// <summary>
@@ -210,6 +218,26 @@ namespace ALDEVIA.Devices
         {
             int profileNumber = GetProfileNumberForChannel(channelNumber);
             AnalogAttributeBase.SetProfileXDirectionXSpan(profileNumber, directions, span);
+        }
+        #endregion
+
+        #region Data logging
+        /// <summary>
+        /// The header of a stored log: its state, time stamp, source, rate, length and the
+        /// calibration of the profile it was taken with.
+        /// </summary>
+        public ISupportDataLoggingPreamble GetDataLoggingPreamble(int logIndex)
+        {
+            return new IHH505DataLoggingPreamble((byte)logIndex, ((IFirmwareVersion2CommunicationInterface)DCI).GetDataLoggingPreamble(logIndex, false));
+        }
+
+        /// <summary>
+        /// Downloads the log that the preamble describes; LogDataService turns the preamble and
+        /// these bytes into readings. The length asked for counts the reply's 5 leading bytes.
+        /// </summary>
+        public byte[] DownloadLog(ISupportDataLoggingPreamble preamble)
+        {
+            return ((IFirmwareVersion2CommunicationInterface)DCI).GetDeviceLogData(preamble.LogNoteIndex, preamble.Length + 5);
         }
         #endregion
     }

@@ -54,7 +54,7 @@ namespace ALDEVIA.Devices
          {
             // Integer arithmetic truncates before the double assignment; with 1000 PPR and 250
             // counts, angle is 360*250/1000 = 90. A zero PPR throws DivideByZeroException.
-            int encoderAcquireValue = (int)new HexToIntegerConverter().ConvertValue(encoderAcquire, 1);
+            int encoderAcquireValue = (int)new HexToIntegerConverter().ConvertValueResponseIsPayload(encoderAcquire);
             // Angle = (360 * Encoder_Reading / Encoder_PPR)
             angle = (360 * encoderAcquireValue / encoderPPR);
             // RPM = (60 * (Sampling_Rate) * Encoder_Reading / Encoder_PPR)
@@ -64,7 +64,7 @@ namespace ALDEVIA.Devices
          // it takes precedence.
          if (encoderPrevious[0] != 0x00 || encoderPrevious[1] != 0x00)
          {
-            int encoderPreviousValue = (int)new HexToIntegerConverter().ConvertValue(encoderPrevious, 1);
+            int encoderPreviousValue = (int)new HexToIntegerConverter().ConvertValueResponseIsPayload(encoderPrevious);
             // Angle = (360 * Encoder_Reading / Encoder_PPR)
             angle = (360 * encoderPreviousValue / encoderPPR);
             // RPM = (60 * (Sampling_Rate) * Encoder_Reading / Encoder_PPR)

@@ -1,0 +1,25 @@
+using ALDEVIA.Devices;
+using Xunit;
+
+namespace PICFirmwareCommunication.Tests
+{
+    public class EncoderTests
+    {
+        [Fact]
+        public void ReadsAngleAndRpmFromTheCountsWithTheStoredPulsesPerRotation()
+        {
+            var qta144 = DeviceFile.Detect<DeviceQTA144>(DetectionTests.QTA144 + "01 0a 00 = 00\n03 14 00 = 03\nencoder = 200 -300\n");
+            ISupportEncoderReading encoder = qta144;
+
+            qta144.SetChannelXPulsesPerRotation(0, 800);
+
+            Assert.Equal(800, qta144.GetChannelXPulsesPerRotation(0));
+            Assert.Equal("100", encoder.GetChannelXEncoderSamplingRate(0));
+            var clockwise = encoder.GetEncoderReadings();
+            Assert.Equal((90.0, 1500.0), (clockwise.ClockwiseAngle, clockwise.ClockwiseRPM));
+            // A counter-clockwise count (second pair) also fills the clockwise fields.
+            var counterClockwise = encoder.GetEncoderReadings();
+            Assert.Equal((135.0, 2250.0), (counterClockwise.ClockwiseAngle, counterClockwise.ClockwiseRPM));
+        }
+    }
+}
