@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using ALDEVIA.Devices;
 using Xunit;
@@ -29,9 +30,15 @@ instrument serial = 2002
         {
             DeviceFile.Attach(USB225 + QTA144);
             var repository = new DeviceRepository();
+            var discovered = new List<Device>();
+            int count = 0;
+            repository.DeviceDiscovered += (sender, device) => discovered.Add(device);
+            repository.DeviceCountDetected += (sender, e) => count = e.Count;
 
             var devices = repository.DetectDevices();
 
+            Assert.Equal(devices, discovered);
+            Assert.Equal(2, count);
             Assert.Collection(devices,
                 d => Assert.IsType<DeviceUSB225>(d),
                 d => Assert.IsType<DeviceQTA144>(d));

@@ -272,7 +272,7 @@ namespace ALDEVIA.Devices
 
         protected override void UpdateProfileChange(int profileNumber)
         {
-            throw new NotImplementedException();
+            DigitalAttributeBase.UpdateProfileNumber(profileNumber);
         }
 
         public new void SetChannelXScaleFactor(int channelNumber, double scaleFactor)

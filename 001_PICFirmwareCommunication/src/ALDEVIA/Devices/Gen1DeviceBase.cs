@@ -233,6 +233,7 @@ namespace ALDEVIA.Devices
             }
 
             ((IFirmwareVersion2CommunicationInterface)this.DCI).SetProfileXNumberOfDirections(profileNumber, value);
+            UpdateProfileChange(profileNumber);
         }
 
         /// <summary>
