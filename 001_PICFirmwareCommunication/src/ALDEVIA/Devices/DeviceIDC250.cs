@@ -462,10 +462,9 @@ namespace ALDEVIA.Devices
         {
             var profileModel = this.GetProfileCalibrationModel<ProfileCalibrationModel>(0) as ISupportDigitalProfileCalibrationModel;
 
-            // The fastest rate is taken here from a separate USB225 lookup table instead of the
-            // channel's own table used in PreStreamingOperations. The two must agree on the last
-            // entry for both paths to choose the same converter.
-            var fastestSamplingRateName = (new DeviceUSB225ProEliteSamplingRateLUT()).GetEntryValues().Last();
+            // The fastest rate is the last entry of the profile's own table, as in
+            // PreStreamingOperations, so both paths choose the same converter.
+            var fastestSamplingRateName = profileModel.SamplingRateLUT.GetEntryValues().Last();
 
             if (profileModel.SamplingRate == fastestSamplingRateName)
             {

@@ -347,7 +347,7 @@ namespace ALDEVIA.Devices
 
         public StreamDataPoint[] GetStreamingDataConverted(object[] args = null)
         {
-            return this.SupportStreaming.GetStreamingDataConverted(null);
+            return this.streamDataConverter.RunDataCollectionParsingLogic(new List<Tuple<string, byte[]>>() { new Tuple<string, byte[]>(DateTime.Now.ToString(), (byte[])GetStreamingData()) }, streamDataConverter.PacketSize, false).ToArray();
         }
 
         /// <summary>

@@ -298,7 +298,7 @@ namespace ALDEVIA.Devices
 
         public StreamDataPoint[] GetStreamingDataConverted(object[] args = null)
         {
-            return SupportStreaming.GetStreamingDataConverted(null);
+            return streamDataConverter.RunDataCollectionParsingLogic(new List<Tuple<string, byte[]>>() { new Tuple<string, byte[]>(DateTime.Now.ToString(), (byte[])GetStreamingData()) }, streamDataConverter.PacketSize, false).ToArray();
         }
 
         public void PostStreamingOperations(object[] arg = null)

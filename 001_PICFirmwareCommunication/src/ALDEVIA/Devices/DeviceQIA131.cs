@@ -174,12 +174,14 @@ namespace ALDEVIA.Devices
 
         public void PreStreamingOperations(object[] args = null)
         {
-            (DCI as IFirmwareVersion2CommunicationInterface).RunPreStreamingOperations();
+            SupportStreaming.GetPreStreamingVariables(GetProfileCalibrationModel<ProfileCalibrationModel>(0) as ISupportDigitalProfileCalibrationModel, GetChannelXSamplingRatePossibleValues(0).Last());
+            SupportStreaming.PreStreamingOperations(args);
         }
 
         public async Task PreStreamingOperationsAsync(object[] args = null)
         {
-            await (DCI as IFirmwareVersion2CommunicationInterface).RunPreStreamingOperationsAsync();
+            SupportStreaming.GetPreStreamingVariables(GetProfileCalibrationModel<ProfileCalibrationModel>(0) as ISupportDigitalProfileCalibrationModel, GetChannelXSamplingRatePossibleValues(0).Last());
+            await SupportStreaming.PreStreamingOperationsAsync(args);
         }
 
         public void SetChannelXLoadingPoint(int channelNumber, LoadingPoint loadingPoint)

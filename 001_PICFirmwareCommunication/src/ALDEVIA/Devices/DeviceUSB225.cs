@@ -391,10 +391,10 @@ namespace ALDEVIA.Devices
         {
             var pcm = GetProfileCalibrationModel<ProfileCalibrationModel>(0) as ISupportDigitalProfileCalibrationModel;
 
-            var lut = new DeviceUSB225ProEliteSamplingRateLUT();
+            var lut = pcm.SamplingRateLUT;
             var maxSR = lut.GetEntryValues().Last();
 
-            // At the maximum rate of the ProElite table, the max-SPS converter is used with 3. At
+            // At the maximum rate of the profile's table, the max-SPS converter is used with 3. At
             // any other rate, the single-ADC converter is used with 4.
             if (pcm.SamplingRate == maxSR)
             {
