@@ -26,7 +26,6 @@ namespace FTD2XX_NET
         public class FT_DEVICE_INFO_NODE
         {
             public string SerialNumber;
-            public string Description;
         }
 
         private SimulatedDevice device;
@@ -45,7 +44,7 @@ namespace FTD2XX_NET
             var devices = SimulatedDevices.Current();
             if (devicelist.Length < devices.Count) return FT_STATUS.FT_INSUFFICIENT_RESOURCES;
             for (int i = 0; i < devices.Count; i++)
-                devicelist[i] = new FT_DEVICE_INFO_NODE { SerialNumber = devices[i].SerialNumber, Description = devices[i].Description };
+                devicelist[i] = new FT_DEVICE_INFO_NODE { SerialNumber = devices[i].SerialNumber };
             return FT_STATUS.FT_OK;
         }
 

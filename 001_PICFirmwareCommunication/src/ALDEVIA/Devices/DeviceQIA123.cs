@@ -347,7 +347,9 @@ namespace ALDEVIA.Devices
 
         public StreamDataPoint[] GetStreamingDataConverted(object[] args = null)
         {
-            return this.streamDataConverter.RunDataCollectionParsingLogic(new List<Tuple<string, byte[]>>() { new Tuple<string, byte[]>(DateTime.Now.ToString(), (byte[])GetStreamingData()) }, streamDataConverter.PacketSize, false).ToArray();
+            Tuple<string, byte[]> streamData = new Tuple<string, byte[]>(DateTime.Now.ToString(), (byte[])GetStreamingData());
+            return this.streamDataConverter.RunDataCollectionParsingLogic(
+                new List<Tuple<string, byte[]>>() { streamData }, streamDataConverter.PacketSize, false).ToArray();
         }
 
         /// <summary>
