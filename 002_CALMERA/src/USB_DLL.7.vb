@@ -240,7 +240,7 @@ Partial Class USB_DLL
 
             Select Case TypeofBoardValue
                 Case 9, 18
-                    Read_Channel_Register(DeviceHandle, ChannelNumber, MemoryLocation)
+                    Read_Channel_Register(_FT_Handle, ChannelNumber, MemoryLocation)
                     If (WriteStatus = "Finished" And ReadStatus = "Finished") Then
                         ' Both settings come from one byte. Bits 4-6 give the gain code 0 to 7 and
                         ' bits 0-3 give the rate code 0 to 15, so Data3 = &H5B gives 5 and 11. Bit
@@ -253,7 +253,7 @@ Partial Class USB_DLL
                     End If
 
                 Case Else
-                    Read_EEPROM_Register(DeviceHandle, MemoryLocation)
+                    Read_EEPROM_Register(_FT_Handle, MemoryLocation)
                     If (WriteStatus = "Finished" And ReadStatus = "Finished") Then
                         PGA_Setting = (Data3 And &H70) / 16
                         Sampling_Rate_Setting = (Data3 And &HF)

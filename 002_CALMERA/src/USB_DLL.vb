@@ -666,7 +666,7 @@ Partial Public Class USB_DLL
         Set_Voltage_Output = ""
 
         If VoltageOutput < 0 Or VoltageOutput > 255 Then
-            _ErrorDescription = "Invalid Loading Point"
+            _ErrorDescription = "Invalid Voltage Output"
             Set_Voltage_Output = "Error"
             Exit Function
         End If

@@ -88,4 +88,33 @@ eeprom 0x6A = 5
         Assert.Equal("5", dll.Get_Unit_Code(h))
     End Sub
 
+    <Fact>
+    Public Sub ADCConfigurationOfTheBoardNamedWhenTwoAreOpen()
+        DeviceFile.Attach("
+[device]
+serial = A
+protocol = gen0
+board = USB220
+eeprom 0x64 = 0x47
+
+[device]
+serial = K
+protocol = gen0
+board = USB220
+eeprom 0x64 = 0x52
+")
+        Dim dll As New USB_DLL()
+        dll.Open_Device_Connection("A")
+        Dim a = dll.DeviceHandle
+        dll.Open_Device_Connection("K")
+        Dim k = dll.DeviceHandle
+
+        Assert.Equal("4", dll.Get_ADC_PGA_Setting(a))
+        Assert.Equal("7", dll.Get_ADC_Sampling_Rate_Setting(a))
+        Assert.Equal("0", dll.Set_ADC_Configuration(a, 9))
+        Assert.Equal("9", dll.Get_ADC_Sampling_Rate_Setting(a))
+        Assert.Equal("4", dll.Get_ADC_PGA_Setting(a))
+        Assert.Equal("2", dll.Get_ADC_Sampling_Rate_Setting(k))
+    End Sub
+
 End Class

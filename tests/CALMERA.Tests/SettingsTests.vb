@@ -61,6 +61,9 @@ eeprom 0x7E = 0
         Assert.Equal("7", dll.Get_Voltage_Output(h))
         Assert.Equal("3", dll.Get_Active_Page_Number(h))
         Assert.Equal("1000", dll.Get_Pulses_Per_Rotation(h))
+
+        Assert.Equal("Error", dll.Set_Voltage_Output(h, 256))
+        Assert.Equal("Invalid Voltage Output", dll.ErrorDescription)
     End Sub
 
     <Fact>
