@@ -295,18 +295,18 @@ namespace FTD2XX_NET
         }
 
         /// <summary>
-        /// Queues the stream packets that are due, paced by channel 0's sampling rate, once the
-        /// queue is empty: one 4-byte packet (H M L C) at a time, or at the top rate all due 3-byte
-        /// packets (H M C), at least two so that the converter can align them.
+        /// Queues every stream packet that has fallen due since streaming began, paced by channel
+        /// 0's sampling rate: 4-byte packets (H M L C), or at the top rate 3-byte packets (H M C),
+        /// at least two so that the converter can align them. A read takes all that is queued.
         /// </summary>
         private void Pump()
         {
-            if (!streaming || Rx.Count > 0) return;
+            if (!streaming) return;
             int key = Get("03 1e", Get("01 0a", new byte[] { 0 }, 1).Take(1).ToArray(), 1)[0];
             bool top = hasTopRate && key == rates.Length - 1;
             long due = (long)((clock.Elapsed.TotalSeconds - streamStart) * (key < rates.Length ? rates[key] : rates[0]));
             if (due - emitted < (top ? 2 : 1)) return;
-            long count = top ? Math.Min(due - emitted, 512) : 1;
+            long count = due - emitted;
             emitted = due;
             for (long i = 0; i < count; i++)
             {

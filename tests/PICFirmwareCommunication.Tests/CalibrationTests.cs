@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.Linq;
 using ALDEVIA.Devices;
 using Xunit;
@@ -59,6 +60,22 @@ namespace PICFirmwareCommunication.Tests
 
             Assert.Equal(new[] { 0f, -500f }, usb225.GetChannelXAllLoadingPointsForDirection(0, CalibrationDirections.Negative).Select(p => p.Load));
             Assert.Equal(-125, usb225.GetChannelXReading(0), 6);
+        }
+
+        [Theory]
+        [InlineData("QIA128")]
+        [InlineData("IDC250")]
+        [InlineData("QIA131")]
+        public void GivesTheLoadingPointsOfTheDirectionAskedFor(string model)
+        {
+            dynamic device = DeviceFile.Detect<Device>("[device]\nserial = FT3\nprotocol = qia\nmodel = " + model
+                + "\n01 0a 00 = 00\n03 17 00 = 02\n03 18 00 00 = float 0\n03 18 00 01 = float 1000\n");
+
+            IEnumerable<LoadingPoint> positive = device.GetProfileXAllLoadingPointsForDirection(0, CalibrationDirections.Positive);
+            IEnumerable<LoadingPoint> negative = device.GetProfileXAllLoadingPointsForDirection(0, CalibrationDirections.Negative);
+
+            Assert.Equal(new[] { 0f, 1000f }, positive.Select(p => p.Load));
+            Assert.Empty(negative);
         }
 
         [Fact]

@@ -21,5 +21,16 @@ namespace PICFirmwareCommunication.Tests
             var counterClockwise = encoder.GetEncoderReadings();
             Assert.Equal((135.0, 2250.0), (counterClockwise.ClockwiseAngle, counterClockwise.ClockwiseRPM));
         }
+
+        [Fact]
+        public void GivesThePulsesPerRotationAndSwitchesTheEncoderThroughItsInterface()
+        {
+            ISupportEncoderReading encoder = DeviceFile.Detect<DeviceQTA144>(DetectionTests.QTA144 + "01 0a 00 = 00\n03 13 00 = 03 e8\n01 3d 00 = 01\n");
+
+            Assert.Equal(1000u, encoder.GetChannelXEncoderPPR(0));
+            Assert.True(encoder.ChannnelXEncoderIsEnabled(0));
+            encoder.SetChannelXEncoderState(0, false);
+            Assert.False(encoder.ChannnelXEncoderIsEnabled(0));
+        }
     }
 }

@@ -25,6 +25,17 @@ namespace PICFirmwareCommunication.Tests
         }
 
         [Fact]
+        public void ReadsBackACalibrationDateOfTheYears2000To2009()
+        {
+            var usb225 = DeviceFile.Detect<DeviceUSB225>(ReadingTests.USB225);
+            var calibrated = new DateTime(2008, 6, 7, 8, 9, 10);
+
+            usb225.SetChannelXCalibrationDateAndTime(0, calibrated);
+
+            Assert.Equal(calibrated, usb225.GetProfileXCalibrationDateAndTime(0));
+        }
+
+        [Fact]
         public void GivesAChannelWithoutAProfileItsDefault()
         {
             var usb225 = DeviceFile.Detect<DeviceUSB225>(ReadingTests.USB225.Replace("01 0a 01 = 02", "01 0a 01 = ff"));

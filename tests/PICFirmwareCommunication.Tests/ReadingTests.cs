@@ -55,6 +55,14 @@ adc 4 = 11744050
         }
 
         [Fact]
+        public void ScalesChannelTwoAgainstTheFullPositiveRange()
+        {
+            var usb225 = DeviceFile.Detect<DeviceUSB225>(USB225 + "adc 2 = 1073741823\n");
+
+            Assert.Equal(1.25, usb225.GetChannelXReading(2), 6);
+        }
+
+        [Fact]
         public void ReadsNoValueWithoutCalibrationPoints()
         {
             var usb225 = DeviceFile.Detect<DeviceUSB225>(USB225.Replace("03 17 00 = 02", "03 17 00 = 00").Replace("03 17 02 = 02", "03 17 02 = 00"));

@@ -36,6 +36,31 @@ namespace PICFirmwareCommunication.Tests
             AssertStopped(device);
         }
 
+        [Fact]
+        public void USB225ReadHoldsEveryPacketDueSinceTheLastRead()
+        {
+            var device = DeviceFile.Detect<DeviceUSB225>(Block("USB225") + Calibration + Points32);
+            device.SetChannelXSamplingRate(0, "1200");
+
+            device.PreStreamingOperations();
+            Thread.Sleep(50);
+            var values = device.GetStreamingDataConverted().Select(p => p.ConvertedValue).ToList();
+            device.PostStreamingOperations();
+
+            AssertLoads(values);
+        }
+
+        [Fact]
+        public void USB225HandsOutTheTopRateConverterAtItsOwnTopRate()
+        {
+            var device = DeviceFile.Detect<DeviceUSB225>(Block("USB225") + Calibration + Points32);
+
+            device.SetChannelXSamplingRate(0, "4800");
+            Assert.IsType<USB225MaxSPSStreamDataConverter>(device.GetStreamDataConverter());
+            device.SetChannelXSamplingRate(0, "2400");
+            Assert.IsType<SingleADCStreamDataConverter>(device.GetStreamDataConverter());
+        }
+
         [Theory]
         [InlineData("QIA123", Points24 + "stream checksum offset = 1\n")]
         [InlineData("QIA128", Points24)]

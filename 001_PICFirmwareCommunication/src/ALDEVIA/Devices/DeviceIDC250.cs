@@ -74,8 +74,7 @@ namespace ALDEVIA.Devices
         public IEnumerable<LoadingPoint> GetProfileXAllLoadingPointsForDirection(int profileNumber, CalibrationDirections direction)
         {
             int translatedValue = TranslateChannelNumberToProfileNumber(profileNumber);
-            // The direction argument is not passed on; Positive is always requested.
-            return DigitalAttributeBase.GetAllLoadingPointsForDirection(CalibrationDirections.Positive, translatedValue);
+            return DigitalAttributeBase.GetAllLoadingPointsForDirection(direction, translatedValue);
         }
 
         public LoadingPoint GetProfileXLoadingPoint(int profileNumber, int calibrationPoint, CalibrationDirections direction)

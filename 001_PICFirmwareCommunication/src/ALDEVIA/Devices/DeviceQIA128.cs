@@ -145,7 +145,7 @@ namespace ALDEVIA.Devices
         /// </summary>
         public IEnumerable<LoadingPoint> GetProfileXAllLoadingPointsForDirection(int profileNumber, CalibrationDirections direction)
         {
-            return DigitalAttributeBase.GetAllLoadingPointsForDirection(CalibrationDirections.Positive, profileNumber);
+            return DigitalAttributeBase.GetAllLoadingPointsForDirection(direction, profileNumber);
         }
 
         public LoadingPoint GetProfileXLoadingPoint(int profileNumber, int calibrationPoint, CalibrationDirections direction)

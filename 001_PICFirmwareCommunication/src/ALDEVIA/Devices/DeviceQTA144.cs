@@ -296,16 +296,18 @@ namespace ALDEVIA.Devices
         }
         public uint GetChannelXEncoderPPR(int channelNumber)
         {
-            throw new NotImplementedException();
+            return (uint)GetChannelXPulsesPerRotation(channelNumber);
         }
 
         public void SetChannelXEncoderState(int channel, bool doEnable)
         {
-            throw new NotImplementedException();
+            var iface = DCI as IFirmwareVersion2CommunicationInterface;
+            iface.SetDeviceChannelEncoderState(channel, doEnable ? 1 : 0);
         }
         public bool ChannnelXEncoderIsEnabled(int channel)
         {
-            throw new NotImplementedException();
+            var iface = DCI as IFirmwareVersion2CommunicationInterface;
+            return iface.GetDeviceChannelEncoderState(channel) != 0;
         }
 
         public bool UseLinearization 

@@ -87,7 +87,7 @@ namespace ALDEVIA.Devices
 
         internal IEnumerable<LoadingPoint> GetProfileXAllLoadingPointsForDirection(int profileNumber, CalibrationDirections direction)
         {
-            return DigitalAttributeBase.GetAllLoadingPointsForDirection(CalibrationDirections.Positive, profileNumber);
+            return DigitalAttributeBase.GetAllLoadingPointsForDirection(direction, profileNumber);
         }
 
         public override IEnumerable<string> GetAvailableProfilesForChannel(int channelNumber)
@@ -212,7 +212,7 @@ namespace ALDEVIA.Devices
                 // Channel 2 is scaled against 2147483647, the full positive range of a signed
                 // 32-bit value, giving 0 to 2.5. For example, a reading of 1073741823 gives about
                 // 1.25.
-                return (adcValue / 2147483647u) * 2.5;
+                return ((double)adcValue / 2147483647u) * 2.5;
             }
             else if (channelNumber == 3)
             {
@@ -410,7 +410,7 @@ namespace ALDEVIA.Devices
         {
             var pcm = GetProfileCalibrationModel<ProfileCalibrationModel>(0) as ISupportDigitalProfileCalibrationModel;
 
-            var lut = new DeviceUSB225ProEliteSamplingRateLUT();
+            var lut = pcm.SamplingRateLUT;
             var maxSR = lut.GetEntryValues().Last();
 
             if (pcm.SamplingRate == maxSR)

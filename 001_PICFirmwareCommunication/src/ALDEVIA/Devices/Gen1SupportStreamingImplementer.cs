@@ -43,7 +43,7 @@ namespace ALDEVIA.Devices
 
          // Requires a prior PreStreamingOperations call; otherwise streamDataConverter is null and
          // this throws.
-         return streamDataConverter.RunDataCollectionParsingLogic(new List<Tuple<string, byte[]>>() { inputItem }, 3, false).ToArray();
+         return streamDataConverter.RunDataCollectionParsingLogic(new List<Tuple<string, byte[]>>() { inputItem }, streamDataConverter.PacketSize, false).ToArray();
       }
 
       public void PostStreamingOperations(object[] arg = null)

@@ -4,8 +4,8 @@ namespace PICFirmwareCommunication.PayLoadConversion
     {
         /// <summary>
         /// Expects bytes in the order day, month, year, hour, minute, second, starting at length
-        /// minus payload minus 1. The year is one byte and is not padded. For example, 1,2,23,4,5,6
-        /// gives "01/02/23 04:05:06".
+        /// minus payload minus 1. The year is one byte, padded like the others, so 1,2,8,4,5,6
+        /// gives "01/02/08 04:05:06".
         /// </summary>
         public override object ConvertValue(byte[] responseData, int payloadSize)
         {
@@ -21,7 +21,7 @@ namespace PICFirmwareCommunication.PayLoadConversion
 
             string day_s = day.ToString().PadLeft(2,'0');
             string month_s = month.ToString().PadLeft(2, '0');
-            string year_s = year.ToString();
+            string year_s = year.ToString().PadLeft(2, '0');
 
             string hour_s = hour.ToString().PadLeft(2, '0');
             string minute_s = minute.ToString().PadLeft(2, '0');
