@@ -120,9 +120,6 @@ namespace ALDEVIA.Devices
             return DigitalAttributeBase.GetProfileXUnitOfMeasure(profileNumber);
         }
 
-        /// <summary>
-        /// The direction argument is not passed on; the positive direction is always queried.
-        /// </summary>
         public IEnumerable<LoadingPoint> GetProfileXAllLoadingPointsForDirection(int profileNumber, CalibrationDirections direction)
         {
             return DigitalAttributeBase.GetAllLoadingPointsForDirection(direction, profileNumber);
