@@ -52,6 +52,7 @@ namespace ALDEVIA.DeviceCommunication
         public FirmwareVersion2CommunicationInterface(int systemIndex, int baudRate = 1000000) : base(systemIndex, baudRate)
         {
             commandExecutionService.BaudRate = (uint)baudRate;
+            commandExecutionService.CommandHasFailed += CommandExecutionService_CommandHasFailed;
         }
 
         /// <summary>
@@ -303,6 +304,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             GetDeviceChannelState command = new GetDeviceChannelState();
             LoggerDebug("GetDeviceChannelState", command);
+            command.Profile = (byte)channelNumber;
             object sensorOutputState = null;
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommand(command, out sensorOutputState);
@@ -690,6 +692,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             GetProfileXUnitOfMeasure command = new GetProfileXUnitOfMeasure();
             LoggerDebug("GetProfileXUnitOfMeasure", command);
+            command.Profile = (byte)profileNumber;
             object output = null;
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommand(command, out output);
@@ -1252,7 +1255,7 @@ namespace ALDEVIA.DeviceCommunication
         }
 
         /// <summary>
-        /// Explicit interface version. Unlike the internal overload, it sets the profile before
+        /// Explicit interface version. Like the internal overload, it sets the profile before
         /// sending.
         /// </summary>
         int IFirmwareVersion2CommunicationInterface.GetProfileXUnitOfMeasure(int profile)
@@ -2304,6 +2307,7 @@ namespace ALDEVIA.DeviceCommunication
         public int GetDeviceChannelDegreeValue(int channelNumber)
         {
             GetDeviceChannelDegreeValue command = new GetDeviceChannelDegreeValue();
+            command.Channel = (byte)channelNumber;
             object output = null;
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommand(command, out output);
