@@ -89,6 +89,7 @@ namespace ALDEVIA.DeviceCommunication
                 }
             } while (boardType == "Error" && retryCount < 3);
             CachedBoardType = boardType;
+            if (boardType == "Error") return boardType;
             // The board reports a numeric identifier, and the lookup table maps it to the model
             // name used by DetermineDevice.
             int boardIdentifier = Convert.ToInt32(boardType);
@@ -130,7 +131,8 @@ namespace ALDEVIA.DeviceCommunication
             // after that it is reused.
             if (_inputEnabledRegister <= 0)
             {
-                _inputEnabledRegister = Int32.Parse(dll.Get_Internal_Register((IntPtr)_systemIndex, 7));
+                OpenPort();
+                _inputEnabledRegister = Int32.Parse(dll.Get_Internal_Register(_deviceHandle, 7));
             }
             // This tests bit 4 of the upper 16 bits, which is bit 20 overall. For example, 1048576
             // / 65536 = 16, and 16 & 16 = 16, so the flag is true.
