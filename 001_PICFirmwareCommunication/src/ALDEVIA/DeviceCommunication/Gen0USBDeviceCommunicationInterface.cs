@@ -129,6 +129,11 @@ namespace ALDEVIA.DeviceCommunication
             }
             while (boardType == "Error" && retryCount < 3);
 
+            if (boardType == "Error")
+            {
+                return boardType;
+            }
+
             // Stored for the streaming request, which passes the raw key, not the model name.
             CachedBoardType = boardType;
 
@@ -159,6 +164,7 @@ namespace ALDEVIA.DeviceCommunication
             commandExecutionService.FTDIDevice.GetSerialNumber(out serialNumber);
             if (!description.Contains(" "))
             {
+                commandExecutionService.ClosePort();
                 return true;
             }
             string deviceName = description.Substring(0, description.IndexOf(" "));
@@ -993,10 +999,12 @@ namespace ALDEVIA.DeviceCommunication
         {
             string valueAdc = dll.Set_Loading_Point((IntPtr)_deviceHandle, loadingPoint.PointIndex, (byte)profileNumber);
 
+            int decimalPoint = GetDecimalPoint((byte)profileNumber);
+
             string valueLoad = dll.Set_Load_of_Loading_Point(
                 (IntPtr)_deviceHandle,
                 loadingPoint.PointIndex,
-                (int)loadingPoint.Load,
+                (int)Math.Round(loadingPoint.Load * Math.Pow(10, decimalPoint)),
                 (byte)profileNumber);
 
             int valueBack;
