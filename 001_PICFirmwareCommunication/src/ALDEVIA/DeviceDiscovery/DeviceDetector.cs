@@ -310,14 +310,14 @@ namespace ALDEVIA.DeviceDiscovery
                                     if ((newDeviceEntry.modelNumber == "IPM650" || newDeviceEntry.modelNumber == "IHH500")
                                        && (communicationInterface as Gen0IHHDeviceCommunicationInterface != null))
                                     {
-                                        latestDevices.Add(newDeviceEntry);
+                                        lock (latestDevices) latestDevices.Add(newDeviceEntry);
                                         deviceFound = true;
                                         communicationInterface.ClosePort();
                                         break;
                                     }
                                     if(!(newDeviceEntry.modelNumber == "IPM650" || newDeviceEntry.modelNumber == "IHH500") )
                                     {
-                                        latestDevices.Add(newDeviceEntry);
+                                        lock (latestDevices) latestDevices.Add(newDeviceEntry);
                                         deviceFound = true;
                                     }
                                     communicationInterface.ClosePort();
@@ -335,7 +335,7 @@ namespace ALDEVIA.DeviceDiscovery
                                 {
                                     var currentDevice = this._currentDevices.First(x => x.index == index);
                                     // Can add the same entry once for each baud rate that throws.
-                                    latestDevices.Add(currentDevice);
+                                    lock (latestDevices) latestDevices.Add(currentDevice);
                                 }
                                 communicationInterface.ClosePort();
                             }
