@@ -102,5 +102,17 @@ namespace PICFirmwareCommunication.Tests
             usb225.UseLinearization = false;
             Assert.Equal(250, usb225.GetChannelXReading(0), 6);
         }
+    
+        [Fact]
+        public void KeepsTheAlarmThresholdOfAScaledIDC250Channel()
+        {
+            var idc250 = DeviceFile.Detect<DeviceIDC250>("[device]\nserial = FT3\nprotocol = qia\nmodel = IDC250\n01 06 = 01\n01 0a 00 = 00\n03 17 00 = 02\n"
+                + "03 18 00 00 = float 0\n03 19 00 00 = uint 2147483648\n03 18 00 01 = float 1000\n03 19 00 01 = uint 2315255808\n");
+
+            idc250.SetChannelXScaleFactor(0, 2);
+            idc250.SetChannelXAlarmXThresholdXValue(0, 1, 0, 500);
+
+            Assert.Equal(500, idc250.GetChannelXAlarmXThresholdXValue(0, 1, 0), 3);
+        }
     }
 }

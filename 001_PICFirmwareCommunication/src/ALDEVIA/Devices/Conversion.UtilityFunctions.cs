@@ -216,7 +216,7 @@ namespace ALDEVIA.Devices
 		/// </summary>
 		public uint GetADCFromCalculatedReading(double calculatedReading)
 		{
-			return (uint)Math.Round((calculatedReading - Offset) / (FullScaleLoadDirection1 * 1f / ((FullScaleValueDirection1 - OffsetValueDirection1) * ScaleFactor)) + OffsetValueDirection1);
+			return (uint)Math.Round((calculatedReading - Offset) / (FullScaleLoadDirection1 * 1f / (FullScaleValueDirection1 - OffsetValueDirection1) * ScaleFactor) + OffsetValueDirection1);
 		}
 	}
 	internal static class UtilityFunctions
