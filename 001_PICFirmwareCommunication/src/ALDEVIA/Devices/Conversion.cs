@@ -35,6 +35,10 @@ namespace ALDEVIA.Devices
             // copy all the attributes of the given conversion if the parameter is not null
             if (copyThis != null)
             {
+                this.LoadingPointValuesDirection1 = (UInt32[])copyThis.LoadingPointValuesDirection1?.Clone();
+                this.LoadingPointValuesDirection2 = (double[])copyThis.LoadingPointValuesDirection2?.Clone();
+                this.LoadOfLoadingPointsDirection1 = (float[])copyThis.LoadOfLoadingPointsDirection1?.Clone();
+                this.LoadOfLoadingPointsDirection2 = (float[])copyThis.LoadOfLoadingPointsDirection2?.Clone();
                 // Writes only into the existing first element of the loading point array, so it
                 // has no effect until LoadingPointValuesDirection1 has been assigned.
                 this.OffsetValueDirection1 = copyThis.OffsetValueDirection1;
