@@ -114,7 +114,7 @@ namespace ALDEVIA.Devices
                 {
                     value = currentOutputLUT.DetermineValueFromKey(0);
                 }
-                else if (final_vOut_final_mA_bit == 1 && zeroV_20mVV_bit == 1)
+                else if (final_vOut_final_mA_bit == 1 && (zeroV_20mVV_bit == 1 || output0_10VBit == 1))
                 {
                     value = currentOutputLUT.DetermineValueFromKey(1);
                 }
