@@ -78,7 +78,11 @@ namespace ALDEVIA.Devices
 
         public bool PulseIsEnabled
         {
-            get { return _pulseIsEnabled; }
+            get
+            {
+                GetIntputAndOutputValues();
+                return _pulseIsEnabled;
+            }
         }
 
         public event EventHandler SamplingRateChanged;
