@@ -129,12 +129,13 @@ namespace ALDEVIA.Devices
         }
 
         /// <summary>
-        /// Unlike GetProfileXSamplingRate, the profile number here is not translated, and no
+        /// As in GetProfileXSamplingRate, the profile number here is translated, and no
         /// SamplingRateChanged event is raised.
         /// </summary>
         public void SetProfileXSamplingRate(int profileNumber, string samplesPerSecond)
         {
-            this._PCIDigitalAttributeService.SetProfileXSamplingRate(profileNumber, samplesPerSecond);
+            int channelNumber = this.TranslateChannelNumberToProfileNumber(profileNumber);
+            this._PCIDigitalAttributeService.SetProfileXSamplingRate(channelNumber, samplesPerSecond);
         }
 
         public string GetProfileXSamplingRate(int profileNumber)
