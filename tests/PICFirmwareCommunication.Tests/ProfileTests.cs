@@ -45,6 +45,14 @@ namespace PICFirmwareCommunication.Tests
         }
 
         [Fact]
+        public void GivesAQIA128ChannelWithoutAProfileTheDefaultOnThatChannel()
+        {
+            var qia128 = DeviceFile.Detect<DeviceQIA128>("[device]\nserial = FT8\nprotocol = qia\nmodel = QIA128\n01 06 = 02\n01 0a 00 = 03\n01 0a 01 = ff\n");
+
+            Assert.Equal(new[] { 3, 0 }, new[] { qia128.GetDeviceChannelSelectedProfileNoCache(0), qia128.GetDeviceChannelSelectedProfileNoCache(1) });
+        }
+
+        [Fact]
         public void ReadsAndWritesTheEeprom()
         {
             var usb225 = DeviceFile.Detect<DeviceUSB225>(ReadingTests.USB225 + "eeprom 100 = 01 02 03\n");

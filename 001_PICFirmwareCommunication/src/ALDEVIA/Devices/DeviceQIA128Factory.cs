@@ -42,13 +42,13 @@ namespace ALDEVIA.Devices
             for (int channelNumber = 0; channelNumber < numberOfDevices; channelNumber++)
             {
                 int profileNumber = dci.GetDeviceChannelSelectedProfile(channelNumber);
-                // When the selected profile is 255, profile 0 is written to channel 0 and read
-                // back from channel 0. The value read back is then used for the current channel's
+                // When the selected profile is 255, profile 0 is written to the current channel and
+                // read back from it. The value read back is then used for the current channel's
                 // model.
                 if(profileNumber == 255)
                 {
-                    dci.SetDeviceChannelSelectedProfile(0, 0);
-                    profileNumber = dci.GetDeviceChannelSelectedProfile(0);
+                    dci.SetDeviceChannelSelectedProfile(channelNumber, 0);
+                    profileNumber = dci.GetDeviceChannelSelectedProfile(channelNumber);
                 }
                 profileCalibrationModels[channelNumber] = new DeviceQIA128ProfileCalibrationModel(profileNumber, channelNumber);
             }
