@@ -140,14 +140,12 @@ namespace ALDEVIA.Devices
 
         public string GetProfileXSamplingRate(int profileNumber)
         {
-            int translatedProfileNumber = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetProfileXSamplingRate(translatedProfileNumber);
+            return DigitalAttributeBase.GetProfileXSamplingRate(profileNumber);
         }
 
         public UnitsOfMeasure GetProfileXUnitOfMeasure(int profileNumber)
         {
-            int translatedProfileNumber = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetProfileXUnitOfMeasure(translatedProfileNumber);
+            return DigitalAttributeBase.GetProfileXUnitOfMeasure(profileNumber);
         }
 
         public void SetChannelXDirectionXOffset(int channelNumber, CalibrationDirections direction, uint offset)
