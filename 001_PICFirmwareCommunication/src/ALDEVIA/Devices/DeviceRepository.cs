@@ -216,6 +216,7 @@ namespace ALDEVIA.Devices
 			{
 				var device = deviceToAdd.CreateDeviceType();
 				AddDeviceEntry(device);
+				_mockedDevicesAdded.Add(device);
 			}
 		}
 
