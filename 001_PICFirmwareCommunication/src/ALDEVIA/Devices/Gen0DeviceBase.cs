@@ -207,12 +207,12 @@ namespace ALDEVIA.Devices
         }
 
         /// <summary>
-        /// The profile number is passed through without translation, unlike the other profile
-        /// methods in this class.
+        /// The profile number is translated, like in the other profile methods in this class.
         /// </summary>
         public void SetProfileXLoadingPoint(int profileNumber, LoadingPoint loadingPoint)
         {
-            DigitalAttributeBase.SetLoadingPoint(loadingPoint, profileNumber);
+            var profile = TranslateChannelNumberToProfileNumber(profileNumber);
+            DigitalAttributeBase.SetLoadingPoint(loadingPoint, profile);
         }
 
         public void SetProfileXNumberOfLoadingPoints(int profileNumber, int numberOfLoadingPoints)
@@ -222,12 +222,14 @@ namespace ALDEVIA.Devices
         }
 
         /// <summary>
-        /// Here too the number is not translated and no SamplingRateChanged event is raised, unlike
+        /// Here too the number is translated and a SamplingRateChanged event is raised, like
         /// SetChannelXSamplingRate.
         /// </summary>
         public void SetProfileXSamplingRate(int profileNumber, string samplesPerSecond)
         {
-            DigitalAttributeBase.SetProfileXSamplingRate(profileNumber, samplesPerSecond);
+            var profile = TranslateChannelNumberToProfileNumber(profileNumber);
+            DigitalAttributeBase.SetProfileXSamplingRate(profile, samplesPerSecond);
+            SamplingRateChanged?.Invoke(this, new EventArgs());
         }
 
         public void SetProfileXUnitOfMeasure(int profileNumber, UnitsOfMeasure unitOfMeasure)
