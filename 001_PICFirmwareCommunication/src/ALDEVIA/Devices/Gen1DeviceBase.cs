@@ -197,11 +197,11 @@ namespace ALDEVIA.Devices
             // Removing the major part leaves "15.3" from "2.15.3", and minor is the text up to the
             // next dot.
             string VerWithoutMajor = fullversion.Substring(firstDot + 1);
-            // With only one dot in the full string, e.g. "2.15", this returns -1 and the Substring
-            // below throws, so a patch part is required here.
+            // With only one dot in the full string, e.g. "2.15", this returns -1 and the whole
+            // remainder is the minor number.
             int lastDot = VerWithoutMajor.IndexOf(".");
 
-            return Int32.Parse(VerWithoutMajor.Substring(0, lastDot));
+            return Int32.Parse(lastDot < 0 ? VerWithoutMajor : VerWithoutMajor.Substring(0, lastDot));
         }
         /// <summary>
 		/// Sets the number of direction(s) on the channelNumber channel's profile to the desired value
