@@ -635,9 +635,9 @@ namespace ALDEVIA.Devices
 					ADCConversionService.OffsetLoadDirection2 = _loadingPointSet.NegativeDirectionOffset == null ? 0 : _loadingPointSet.NegativeDirectionOffset.Load;
 					ADCConversionService.OffsetValueDirection1 = _loadingPointSet.PositiveDirectionOffset.ADCValue;
 					ADCConversionService.OffsetValueDirection2 = _loadingPointSet.NegativeDirectionOffset == null ? (uint)0 : _loadingPointSet.NegativeDirectionOffset.ADCValue;
-					ADCConversionService.Offset = ADCConversionService.Offset;
+					ADCConversionService.Offset = ADCConversionOffset ?? ADCConversionService.Offset;
 					// A scale factor of 0 is replaced with 1, while any other value is kept.
-					ADCConversionService.ScaleFactor = ADCConversionService.ScaleFactor == 0 ? 1 : ADCConversionService.ScaleFactor;
+					ADCConversionService.ScaleFactor = (ScaleFactor ?? ADCConversionService.ScaleFactor) == 0 ? 1 : (ScaleFactor ?? ADCConversionService.ScaleFactor);
 				}
 				else
 				{
