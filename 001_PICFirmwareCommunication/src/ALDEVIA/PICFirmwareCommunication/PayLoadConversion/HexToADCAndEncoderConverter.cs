@@ -17,15 +17,15 @@ namespace ALDEVIA.PICFirmwareCommunication.PayLoadConversion {
             var secondStart = firstStop;
             var secondStop = len - 1;
             for (var i = firstIndex; i < firstStop; i++) {
-                actualADCHex[i - firstIndex] = Convert.ToByte(responseData[i]);
+                actualADCHex[i - firstStop + 4] = Convert.ToByte(responseData[i]);
             }
 
             for (var j = secondStart; j < secondStop; j++) {
                 actualEncoderHex[j - secondStart] = Convert.ToByte(responseData[j]);
             }
             // The bytes are reversed so that BitConverter, on a little-endian machine, reads them
-            // as big-endian. A half shorter than 4 bytes is zero-padded at the end and so ends up
-            // shifted left.
+            // as big-endian. An ADC half shorter than 4 bytes is placed at the end, so the leading
+            // bytes stay zero.
             var actualADCHexString = BitConverter.ToUInt32(actualADCHex.Reverse().ToArray(), 0);
             return Tuple.Create(actualADCHexString, actualEncoderHex);
         }
