@@ -1,6 +1,9 @@
+using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Threading;
 using ALDEVIA.CommonEnums;
+using ALDEVIA.DeviceCommunication;
 using ALDEVIA.Devices;
 using ALDEVIA.EventArgExtensions;
 using ALDEVIA.Services.StreamingServices.Gen1StreamDataConverter.IHH505StreamingService;
@@ -53,6 +56,22 @@ log 1 = 03 04 01 00 00 4
             var readings = new LogDataService(preamble, ihh505.DownloadLog(preamble)).ConvertRawDataToEngineeringUnit();
 
             Assert.Equal(new[] { (90.0, 0.0, 1500.0, 0.0), (0.0, 180.0, 0.0, 3000.0) }, readings.Select(r => (r.CWAngle, r.CCWAngle, r.CWRpm, r.CCWRpm)));
+        }
+    
+        [Fact]
+        public void DatesALogStartedOnATwelveHourClockInTheAfternoon()
+        {
+            var ihh505 = DeviceFile.Detect<DeviceIHH505>(IHH505);
+            var dci = (IFirmwareVersion2CommunicationInterface)ihh505.DCI;
+
+            dci.SetSystemTimeSettings(false, true, 0x01, 0x30, 0x00);
+            dci.SetDeviceLogStartState(1, 1);
+            Thread.Sleep(200);
+            dci.SetDeviceLogStartState(1, 0);
+            var preamble = ihh505.GetDataLoggingPreamble(1);
+            var readings = new LogDataService(preamble, ihh505.DownloadLog(preamble)).ConvertRawDataToEngineeringUnit();
+
+            Assert.Equal(13, DateTime.Parse(readings.First().TimeStamp).Hour);
         }
     }
 }

@@ -77,12 +77,13 @@ namespace ALDEVIA.Services.StreamingServices.Gen1StreamDataConverter.IHH505Strea
 
         private void ConvertData() {
             var stringTime = Preamble.LogDate + " " + Preamble.LogTime;
-            // For a 12-hour clock, the last three characters are cut off, which assumes they are a
-            // space followed by AM or PM. The hour is then read as 24-hour.
+            // For a 12-hour clock, the time is assumed to end with a space followed by AM or PM,
+            // and the hour is read together with that marker.
+            var timeFormat = "MM/dd/yy HH:mm:ss";
             if (Preamble.IsMilitaryTime == 0) {
-                stringTime = stringTime.Substring(0, stringTime.Length - 3);
+                timeFormat = "MM/dd/yy hh:mm:ss tt";
             }
-            var time = DateTime.ParseExact(stringTime, "MM/dd/yy HH:mm:ss", CultureInfo.InvariantCulture);
+            var time = DateTime.ParseExact(stringTime, timeFormat, CultureInfo.InvariantCulture);
             this.streamConversionService.samplingRate = SamplingRateToInt();
             // Encoder logs and ADC logs use the same configured rate.
             this.streamConversionService.encoderSamplingRate = SamplingRateToInt();
