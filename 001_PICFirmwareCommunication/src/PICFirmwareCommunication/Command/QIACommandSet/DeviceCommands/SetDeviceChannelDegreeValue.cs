@@ -5,7 +5,7 @@ using PICFirmwareCommunication.PayLoadConversion;
 namespace PICFirmwareCommunication.Command.QIACommandSet.DeviceCommands
 {
     /// <summary>
-    /// Opcode 0x02/0x4F. Five argument bytes are sent: a leading zero, then the float.
+    /// Opcode 0x02/0x4F. Five argument bytes are sent: the channel, then the float.
     /// </summary>
     internal class SetDeviceChannelDegreeValue : CommandBase
     {
@@ -25,13 +25,13 @@ namespace PICFirmwareCommunication.Command.QIACommandSet.DeviceCommands
         }
 
         /// <summary>
-        /// The first argument byte is always 0, so Channel is never sent. The float bytes are
+        /// The first argument byte is the Channel. The float bytes are
         /// copied in BitConverter order, which is little-endian on the usual platforms, unlike the
         /// reversed order in GetDeviceLogData.
         /// </summary>
         public override byte[] ToByteArray()
         {
-            _arguementData[0] = 0x00;
+            _arguementData[0] = (byte)Channel;
             byte[] degreeBytes = BitConverter.GetBytes(DegreeValue);
             _arguementData[1] = degreeBytes[0];
             _arguementData[2] = degreeBytes[1];
