@@ -14,7 +14,7 @@ namespace PICFirmwareCommunication.Command.QIACommandSet.ProfileCommands
         {
             _commandHigh = 4;
             _commandLow = 10;
-            SendSize = 7;
+            SendSize = 8;
             ReceiveSize = 5;
             PayloadSize = 2;
             ArgumentSize = 1;
