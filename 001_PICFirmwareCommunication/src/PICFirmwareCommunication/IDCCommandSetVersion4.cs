@@ -291,6 +291,7 @@ namespace PICFirmwareCommunication
         {
             var setProfileXDirectionXSensitivityCommand = new SetChannelXDirectionXSensitivityCommand();
             setProfileXDirectionXSensitivityCommand.Profile = channelNumber;
+            setProfileXDirectionXSensitivityCommand.Direction = direction;
             return ExecuteCommand(deviceHandle, setProfileXDirectionXSensitivityCommand, sensitivityToSet);
         }
 
@@ -319,6 +320,7 @@ namespace PICFirmwareCommunication
         {
             var getProfileXAnalogToDigitalConversionAtPointX = new GetChannelXAnalogToDigitalConversionAtPointXCommand();
             getProfileXAnalogToDigitalConversionAtPointX.Profile = channelnumber;
+            getProfileXAnalogToDigitalConversionAtPointX.CalibrationPoint = pointX;
             object analogToDigitalPointValue = 0;
             var result = ExecuteCommand(deviceHandle, getProfileXAnalogToDigitalConversionAtPointX, out analogToDigitalPointValue);
             digitalPointValue = ConvertReturnValue<uint>(analogToDigitalPointValue);
@@ -387,6 +389,7 @@ namespace PICFirmwareCommunication
         public StatusCode GetChannelXShuntOutput(IntPtr deviceHandle, byte channelNumber, out uint resistorValue)
         {
             var getProfileXShuntOutputCommand = new GetChannelXShuntOutputCommand();
+            getProfileXShuntOutputCommand.Profile = channelNumber;
             object shuntValue = 0;
             var result = ExecuteCommand(deviceHandle, getProfileXShuntOutputCommand, out shuntValue);
             resistorValue = ConvertReturnValue<uint>(shuntValue);
@@ -493,9 +496,13 @@ namespace PICFirmwareCommunication
             FTD2XX.FTGetQueueStatus(deviceHandle, ref bytesAvailable);
             // When nothing is queued, the command's own default reply size is kept.
             stopStreamingCommand.ReceiveSize = (bytesAvailable > 0) ? bytesAvailable : stopStreamingCommand.ReceiveSize;
-            // This overload drains the queue before writing. Anything queued between the sample
-            // above and that drain is read and discarded, not returned.
-            return ExecuteCommand(deviceHandle, stopStreamingCommand, out remaingData);
+            // The queue is not drained before writing, so the buffered data is read back with
+            // the reply instead of being discarded.
+            WriteCommand(deviceHandle, stopStreamingCommand);
+            var readResult = ReadCommand(deviceHandle, stopStreamingCommand, out byte[] readContents, out int bytesRead);
+            var result = StatusCodeGenerator(readResult, EnsurePacketValidity(readContents), stopStreamingCommand, bytesRead);
+            remaingData = stopStreamingCommand.ConvertReturnValue(readContents);
+            return result;
         }
 
         public StatusCode SetChannelXNumberOfLoadingPoints(IntPtr deviceHandle, byte channelNumber, int numberOfLoadingPointsToSet)
@@ -814,6 +821,7 @@ namespace PICFirmwareCommunication
         {
             var getPAdVatX = new GetChannelXPhysicallyAppliedLoadAtPointXCommand();
             getPAdVatX.Profile = channelNumber;
+            getPAdVatX.CalibrationPoint = pointX;
             object dataValue = 0;
             var result = ExecuteCommand(deviceHandle, getPAdVatX, out dataValue);
             appliedLoad = ConvertReturnValue<uint>(dataValue);
@@ -824,6 +832,7 @@ namespace PICFirmwareCommunication
         {
             var getDigitalToAnalogConversionAtxCommand = new GetChannelXDigitalToAnalogConversionAtPointXCommand();
             getDigitalToAnalogConversionAtxCommand.Profile = channelNumber;
+            getDigitalToAnalogConversionAtxCommand.CalibrationPoint = pointX;
             object dataValue = 0;
             var result = ExecuteCommand(deviceHandle, getDigitalToAnalogConversionAtxCommand, out dataValue);
             analogValue = ConvertReturnValue<uint>(dataValue);
