@@ -10,6 +10,8 @@ namespace PICFirmwareCommunication.IDCCommands.GetCommands
     {
         public byte Profile { get; set; }
 
+        public byte CalibrationPoint { get; set; }
+
         public override void InitializeProperties()
         {
             _commandHigh = 0x01;
@@ -24,6 +26,7 @@ namespace PICFirmwareCommunication.IDCCommands.GetCommands
         public override byte[] ToByteArray()
         {
             _arguementData[0] = Profile;
+            _arguementData[1] = CalibrationPoint;
             return base.ToByteArray();
         }
     }
