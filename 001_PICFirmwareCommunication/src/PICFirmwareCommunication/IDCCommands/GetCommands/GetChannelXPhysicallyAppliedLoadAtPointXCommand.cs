@@ -23,10 +23,13 @@ namespace PICFirmwareCommunication.IDCCommands.GetCommands
 
         public byte Profile { get; set; }
 
+        public byte CalibrationPoint { get; set; }
+
         public override byte[] ToByteArray()
         {
             //set the profile argument in the argument data byte array
             _arguementData[0] = Profile;
+            _arguementData[1] = CalibrationPoint;
 
             // The base fills argument byte 0 from ISupportProfile again, so both writes store the
             // same Profile value.
