@@ -4,7 +4,7 @@ using PICFirmwareCommunication.PayLoadConversion;
 namespace PICFirmwareCommunication.IDCCommands.SetCommands
 {
     /// <summary>
-    /// Only argument byte 0 is set here, to the profile. The second argument byte stays zero.
+    /// Only argument byte 0 is set here, to the profile.
     /// </summary>
     class SetChannelXChannelNumberCommand : CommandBase, ISupportProfile
     {
@@ -17,7 +17,7 @@ namespace PICFirmwareCommunication.IDCCommands.SetCommands
             SendSize = 0x07;
             ReceiveSize = 0x06;
             PayloadSize = 1;
-            ArgumentSize = 2;
+            ArgumentSize = 1;
             returnValueConverter = new NullConverter();
         }
 
