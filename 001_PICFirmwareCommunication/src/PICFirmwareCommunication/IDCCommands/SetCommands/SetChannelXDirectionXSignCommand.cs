@@ -16,7 +16,7 @@ namespace PICFirmwareCommunication.IDCCommands.SetCommands
         {
             _commandHigh = 0x02;
             _commandLow = 0x1B;
-            SendSize = 0x0B;
+            SendSize = 0x08;
             ReceiveSize = 0x05;
             PayloadSize = 1;
             ArgumentSize = 2;
