@@ -14,10 +14,10 @@ namespace PICFirmwareCommunication.IDCCommands.SetCommands
         {
             _commandHigh = 0x02;
             _commandLow = 0x09;
-            SendSize = 0x09;
+            SendSize = 0x0A;
             ReceiveSize = 0x05;
             PayloadSize = 4;
-            ArgumentSize = 5;
+            ArgumentSize = 1;
             returnValueConverter = new NullConverter();
         }
 
