@@ -63,19 +63,22 @@ namespace PICFirmwareCommunication.SerialCommunicationMedium
         }
         
         /// <summary>
-        /// This overload takes no lock, so it can run at the same time as the locked overloads.
+        /// This overload takes the same lock as the other overloads.
         /// </summary>
         public CommonEnums.CommonEnums.StatusCode ExecuteCommand(CommandBase command, bool canFail = true)
         {
-            byte[] cmdResponse = null;
-            var finalStatusCode = RunExecution(_deviceHandle, command, ref cmdResponse);
-
-            if (canFail)
+            lock (lockObj)
             {
-                EnsureStatusCodeOK(finalStatusCode);
-            }
+                byte[] cmdResponse = null;
+                var finalStatusCode = RunExecution(_deviceHandle, command, ref cmdResponse);
 
-            return finalStatusCode;
+                if (canFail)
+                {
+                    EnsureStatusCodeOK(finalStatusCode);
+                }
+
+                return finalStatusCode;
+            }
         }
 
         public CommonEnums.CommonEnums.StatusCode ExecuteCommandWithTimeout(CommandBase command, out object param, int timeout = 50, bool canFail = true)
@@ -153,20 +156,23 @@ namespace PICFirmwareCommunication.SerialCommunicationMedium
         /// </summary>
         public byte[] ExecuteCommandReturnRawByteValues(CommandBase command)
         {
-            uint serialInBuffer = 0;
-            FTDIDevice.GetRxBytesAvailable(ref serialInBuffer);
-            command.ReceiveSize = (int)serialInBuffer;
-
-            if (command.ReceiveSize == 0)
+            lock (lockObj)
             {
-                command.ReceiveSize = 5;
-            }
+                uint serialInBuffer = 0;
+                FTDIDevice.GetRxBytesAvailable(ref serialInBuffer);
+                command.ReceiveSize = (int)serialInBuffer;
+
+                if (command.ReceiveSize == 0)
+                {
+                    command.ReceiveSize = 5;
+                }
             
 
-            byte[] cmdResponse = null;
-            RunExecutionNoValidty(_deviceHandle, command, ref cmdResponse);
+                byte[] cmdResponse = null;
+                RunExecutionNoValidty(_deviceHandle, command, ref cmdResponse);
             
-            return cmdResponse;
+                return cmdResponse;
+            }
         }
 
         public byte[] ExecuteCommandNoChecksumRawByteValuesWithTimeout(CommandBase command, int timeout)
