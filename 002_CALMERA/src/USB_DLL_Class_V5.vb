@@ -602,9 +602,9 @@ Partial Public Class USB_DLL
         If SerialNumber >= &H0 And SerialNumber <= &HFFFFFF Then
             ' Split into three bytes, most significant first. For example, 123456 = &H01E240 gives
             ' High 1, Middle 226 (&HE2) and Low 64 (&H40).
-            HighByte = CInt(SerialNumber \ &H10000)
-            MiddleByte = CInt((SerialNumber - (HighByte * &H10000)) \ &H100)
-            LowByte = CInt(SerialNumber Mod &H100)
+            HighByte = SerialNumber \ &H10000
+            MiddleByte = (SerialNumber - (HighByte * &H10000)) \ &H100
+            LowByte = SerialNumber Mod &H100
         Else
             _ErrorDescription = "Invalid Serial Number"
             Set_Sensor_Identification_Number = "Error"
