@@ -120,7 +120,7 @@ namespace ALDEVIA.DeviceCommunication
             do
             {
                 OpenPort();
-                boardType = dll.Get_Type_of_Board((IntPtr)_deviceHandle);
+                boardType = dll.Get_Type_of_Board(_deviceHandle);
                 if (boardType == "Error")
                 {
                     retryCount++;
@@ -211,7 +211,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             OpenPort();
             int value = 0;
-            Func<string> command = () => { return dll.Get_Unit_Code((IntPtr)_deviceHandle, sensorOutputNumber); };
+            Func<string> command = () => { return dll.Get_Unit_Code(_deviceHandle, sensorOutputNumber); };
             // A reply that does not parse, including "Error" after retries, gives -1.
             if (!int.TryParse(RunCommand(command), out value))
             {
@@ -247,7 +247,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             OpenPort();
             int value = 0;
-            int.TryParse(dll.Get_Rotation_Values((IntPtr)_deviceHandle), out value);
+            int.TryParse(dll.Get_Rotation_Values(_deviceHandle), out value);
             
 
         }
@@ -275,200 +275,200 @@ namespace ALDEVIA.DeviceCommunication
         public int GetDecimalPoint(byte sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Decimal_Point((IntPtr)_deviceHandle, sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Decimal_Point(_deviceHandle, sensorOutputNumber));
         }
 
         public int GetSensitivity(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Sensitivity((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Sensitivity(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetBridgeResistance(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Bridge_Resistance((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Bridge_Resistance(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetDirection(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Direction((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Direction(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetShuntValue(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Shunt_Value((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Shunt_Value(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetCalibrationCode(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Calibration_Code((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Calibration_Code(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetCalibrationDay(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Calibration_Day((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Calibration_Day(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetCalibrationMonth(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Calibration_Month((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Calibration_Month(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetCalibrationYear(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Calibration_Year((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Calibration_Year(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetPulsesPerRotation(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Pulses_Per_Rotation((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Pulses_Per_Rotation(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetCrossTalk(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_CrossTalk((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_CrossTalk(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetNumberOfActiveChannels(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Number_of_Active_Channels((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Number_of_Active_Channels(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetActivePageNumber(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Active_Page_Number((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Active_Page_Number(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public string GetDesitnationMacAddress(int sensorOutputNumber)
         {
             OpenPort();
-            return dll.Get_Destination_MAC_Address((IntPtr)_deviceHandle, (byte)sensorOutputNumber);
+            return dll.Get_Destination_MAC_Address(_deviceHandle, (byte)sensorOutputNumber);
         }
 
         internal int GetLoadingPointLoadValue(int profileNumber, int loadingPoint)
         {
             OpenPort();
             int value = 0;
-            int.TryParse(dll.Get_Load_of_Loading_Point((IntPtr)_deviceHandle, loadingPoint, (byte)profileNumber), out value);
+            int.TryParse(dll.Get_Load_of_Loading_Point(_deviceHandle, loadingPoint, (byte)profileNumber), out value);
             return value;
         }
 
         public void ResetBoard()
         {
-            dll.Reset_Board((IntPtr)_deviceHandle);
+            dll.Reset_Board(_deviceHandle);
         }
 
         public SetCommandResult SetUnitCode(byte sensorOutputNumber, int value)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Unit_Code((IntPtr)_deviceHandle, value, sensorOutputNumber));
+            return ToCommandResult(dll.Set_Unit_Code(_deviceHandle, value, sensorOutputNumber));
         }
 
         public SetCommandResult SetDecimalPoint(int sensorOutputNumber, int value)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Decimal_Point((IntPtr)_deviceHandle, value, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Decimal_Point(_deviceHandle, value, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetADCConfiguration(int sensorOutputNumber, int samplingRate)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_ADC_Configuration((IntPtr)_deviceHandle, (byte)samplingRate, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_ADC_Configuration(_deviceHandle, (byte)samplingRate, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetVoltageOutput(int sensorOutputNumber, int voltageOutput)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Voltage_Output((IntPtr)_deviceHandle, voltageOutput, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Voltage_Output(_deviceHandle, voltageOutput, (byte)sensorOutputNumber));
         }
 
         public int GetVoltageOutput(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Voltage_Output((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Voltage_Output(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetDigitalComponents(int sensorOutputNumber, byte switchNumber, byte highByte, byte lowByte)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Digital_Components((IntPtr)_deviceHandle, switchNumber, highByte, lowByte, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Digital_Components(_deviceHandle, switchNumber, highByte, lowByte, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetCalibrationMode(int sensorOutputNumber, byte potentiometerNumber, byte adjustment)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Calibration_Mode((IntPtr)_deviceHandle, potentiometerNumber, adjustment, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Calibration_Mode(_deviceHandle, potentiometerNumber, adjustment, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetSensitivity(int sensorOutputNumber, int sensitivity)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Sensitivity((IntPtr)_deviceHandle, sensitivity, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Sensitivity(_deviceHandle, sensitivity, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetBridgeResistance(int sensorOutputNumber, int bridgeResistance)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Bridge_Resistance((IntPtr)_deviceHandle, bridgeResistance, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Bridge_Resistance(_deviceHandle, bridgeResistance, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetDirection(int sensorOutputNumber, int value)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Direction((IntPtr)_deviceHandle, (byte)value, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Direction(_deviceHandle, (byte)value, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetZeroCorrection(int sensorOutputNumber, int zeroCorrection, int point, int typeOfCalibration)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Zero_Correction((IntPtr)_deviceHandle, point, zeroCorrection, (byte)sensorOutputNumber, typeOfCalibration));
+            return ToCommandResult(dll.Set_Zero_Correction(_deviceHandle, point, zeroCorrection, (byte)sensorOutputNumber, typeOfCalibration));
         }
 
         public SetCommandResult SetShuntValue(int sensorOutputNumber, int shuntValue)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Shunt_Value((IntPtr)_deviceHandle, shuntValue, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Shunt_Value(_deviceHandle, shuntValue, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetCalibrationCode(int sensorOutputNumber, int calibrationCode)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Calibration_Code((IntPtr)_deviceHandle, calibrationCode, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Calibration_Code(_deviceHandle, calibrationCode, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetCalibrationDay(int sensorOutputNumber, int day)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Calibration_Day((IntPtr)_deviceHandle, day, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Calibration_Day(_deviceHandle, day, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetCalibrationMonth(int sensorOutputNumber, int month)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Calibration_Month((IntPtr)_deviceHandle, month, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Calibration_Month(_deviceHandle, month, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetCalibrationYear(int sensorOutputNumber, int year)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Calibration_Year((IntPtr)_deviceHandle, year, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Calibration_Year(_deviceHandle, year, (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetPulsesPerRotation(int sensorOutputNumber, int pulses)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Pulses_Per_Rotation((IntPtr)_deviceHandle, pulses, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Pulses_Per_Rotation(_deviceHandle, pulses, (byte)sensorOutputNumber));
         }
 
         public override string GetInstrumentSerialNumber()
@@ -488,7 +488,7 @@ namespace ALDEVIA.DeviceCommunication
         public override uint GetProfileXSensorSerialNumber(int sensorOutputNumber)
         {
             OpenPort();
-            Func<string> command = () => { return dll.Get_Sensor_Identification_Number((IntPtr)_deviceHandle, Convert.ToByte(sensorOutputNumber)); };
+            Func<string> command = () => { return dll.Get_Sensor_Identification_Number(_deviceHandle, Convert.ToByte(sensorOutputNumber)); };
             // uint.Parse throws if the retried reply is not a number, for example "Error".
             return uint.Parse(RunCommand(command));
         }
@@ -496,7 +496,7 @@ namespace ALDEVIA.DeviceCommunication
         public override uint NormalDataRequest(int sensorOutputNumber)
         {
             OpenPort();
-            Func<string> command = () => { return dll.Normal_Data_Request((IntPtr)_deviceHandle, Convert.ToByte(sensorOutputNumber)); };
+            Func<string> command = () => { return dll.Normal_Data_Request(_deviceHandle, Convert.ToByte(sensorOutputNumber)); };
             return ConvertHelper.ParseUintString(RunCommand(command));
         }
 
@@ -520,7 +520,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             if (_portIsOpen)
             {
-                dll.Close_Device_Connection((IntPtr)_deviceHandle);
+                dll.Close_Device_Connection(_deviceHandle);
                 _portIsOpen = false;
                 // The handle is cleared so a stale one is never passed after closing.
                 _deviceHandle = IntPtr.Zero;
@@ -536,116 +536,116 @@ namespace ALDEVIA.DeviceCommunication
         public override string GetFirmwareYear()
         {
             OpenPort();
-            return dll.Get_Firmware_Year((IntPtr)_deviceHandle);
+            return dll.Get_Firmware_Year(_deviceHandle);
         }
 
         public override string GetFirmwareMonth()
         {
             OpenPort();
-            return dll.Get_Firmware_Month((IntPtr)_deviceHandle);
+            return dll.Get_Firmware_Month(_deviceHandle);
         }
 
         public int GetADCPGASetting(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_ADC_PGA_Setting((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_ADC_PGA_Setting(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public override int GetProfileXSamplingRate(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_ADC_Sampling_Rate_Setting((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_ADC_Sampling_Rate_Setting(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public string GetSensorIdentificationNumber(int sensorOutputNumber)
         {
             OpenPort();
-            return dll.Get_Sensor_Identification_Number((IntPtr)_deviceHandle, (byte)sensorOutputNumber);
+            return dll.Get_Sensor_Identification_Number(_deviceHandle, (byte)sensorOutputNumber);
         }
 
         public int GetAverageSetting(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Average_Setting((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Average_Setting(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetOutputType(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Output_Type((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Output_Type(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetExcitation(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Excitation((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Excitation(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetAnalogVoltageOutput(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Analog_Voltage_Output((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Analog_Voltage_Output(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetGainSwitch(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Gain_Switch((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Gain_Switch(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetPolarity(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Polarity((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Polarity(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetShuntResistor(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Shunt_Resistor((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Shunt_Resistor(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetSensorSensitivity(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Sensor_Sensitivity((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Sensor_Sensitivity(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetZeroPotentiometer(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Zero_Potentiometer((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Zero_Potentiometer(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetSpan1Potentiometer(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Span_1_Potentiometer((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Span_1_Potentiometer(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetSpan2Potentiometer(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Span_2_Potentiometer((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Span_2_Potentiometer(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetBaudRate(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_Baud_Rate((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_Baud_Rate(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetRS232OutputFormat(int sensorOutputNumber)
         {
             OpenPort();
-            return ParseOrFailure(dll.Get_RS232_Output_Format((IntPtr)_deviceHandle, (byte)sensorOutputNumber));
+            return ParseOrFailure(dll.Get_RS232_Output_Format(_deviceHandle, (byte)sensorOutputNumber));
         }
 
         public int GetNumberOfLoadingPoints(int sensorOutputNumber)
         {
             OpenPort();
             int value = 0;
-            if (!int.TryParse(dll.Get_Number_of_Loading_Points((IntPtr)_deviceHandle, (byte)sensorOutputNumber), out value))
+            if (!int.TryParse(dll.Get_Number_of_Loading_Points(_deviceHandle, (byte)sensorOutputNumber), out value))
             {
                 return -1;
             }
@@ -659,7 +659,7 @@ namespace ALDEVIA.DeviceCommunication
             OpenPort();
             uint value = 0;
             // A reply that does not parse gives 0 here, not -1.
-            if (!uint.TryParse(dll.Get_Offset_Value((IntPtr)_deviceHandle, (byte)sensorOutputNumber), out value))
+            if (!uint.TryParse(dll.Get_Offset_Value(_deviceHandle, (byte)sensorOutputNumber), out value))
             {
                 return 0;
             }
@@ -670,7 +670,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             OpenPort();
             uint value = 0;
-            if (!uint.TryParse(dll.Get_Fullscale_Value((IntPtr)_deviceHandle, (byte)sensorOutputNumber), out value))
+            if (!uint.TryParse(dll.Get_Fullscale_Value(_deviceHandle, (byte)sensorOutputNumber), out value))
             {
                 return 0;
             }
@@ -682,7 +682,7 @@ namespace ALDEVIA.DeviceCommunication
             OpenPort();
             float value = 0f;
             // Float reads report a failure as NaN.
-            if (!float.TryParse(dll.Get_Offset_Load((IntPtr)_deviceHandle, (byte)sensorOutputNumber), out value))
+            if (!float.TryParse(dll.Get_Offset_Load(_deviceHandle, (byte)sensorOutputNumber), out value))
             {
                 return float.NaN;
             }
@@ -697,7 +697,7 @@ namespace ALDEVIA.DeviceCommunication
             for (int pointIndex = 0; pointIndex < numberOfPoints; pointIndex++)
             {
                 float load = 0f;
-                if (float.TryParse(dll.Get_Load_of_Loading_Point((IntPtr)_deviceHandle, pointIndex, (byte)sensorOutputNumber), out load))
+                if (float.TryParse(dll.Get_Load_of_Loading_Point(_deviceHandle, pointIndex, (byte)sensorOutputNumber), out load))
                 {
                     loads.Add(load);
                 }
@@ -715,7 +715,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             OpenPort();
             float value = 0f;
-            if (!float.TryParse(dll.Get_Fullscale_Load((IntPtr)_deviceHandle, (byte)sensorOutputNumber), out value))
+            if (!float.TryParse(dll.Get_Fullscale_Load(_deviceHandle, (byte)sensorOutputNumber), out value))
             {
                 return float.NaN;
             }
@@ -791,7 +791,7 @@ namespace ALDEVIA.DeviceCommunication
             for (int pointIndex = 0; pointIndex < numberOfPoints; pointIndex++)
             {
                 uint adcValue = 0;
-                if (uint.TryParse(dll.Get_Loading_Point((IntPtr)_deviceHandle, pointIndex, (byte)sensorOutputNumber, 0), out adcValue))
+                if (uint.TryParse(dll.Get_Loading_Point(_deviceHandle, pointIndex, (byte)sensorOutputNumber, 0), out adcValue))
                 {
                     loadingPoints.Add(adcValue);
                 }
@@ -808,13 +808,13 @@ namespace ALDEVIA.DeviceCommunication
         {
             OpenPort();
             // int.Parse throws if the serial number text is not an int.
-            return ToCommandResult(dll.Set_Sensor_Identification_Number((IntPtr)_deviceHandle, int.Parse(value), (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Sensor_Identification_Number(_deviceHandle, int.Parse(value), (byte)sensorOutputNumber));
         }
 
         public SetCommandResult SetLoadingPoint(int sensorOutputNumber, int loadingPoint)
         {
             OpenPort();
-            return ToCommandResult(dll.Set_Loading_Point((IntPtr)_deviceHandle, loadingPoint, (byte)sensorOutputNumber));
+            return ToCommandResult(dll.Set_Loading_Point(_deviceHandle, loadingPoint, (byte)sensorOutputNumber));
         }
 
         /// <summary>
@@ -844,19 +844,19 @@ namespace ALDEVIA.DeviceCommunication
 
             // int.Parse throws if the digits do not form an int.
             int loadValue = int.Parse(digits);
-            dll.Set_Load_of_Loading_Point((IntPtr)_deviceHandle, loadingPoint, loadValue, (byte)sensorOutputNumber);
+            dll.Set_Load_of_Loading_Point(_deviceHandle, loadingPoint, loadValue, (byte)sensorOutputNumber);
         }
 
         public void SetSensorConfiguration(int sensorOutputNumber, int sensorConfiguration)
         {
             OpenPort();
-            dll.Set_Sensor_Configuration((IntPtr)_deviceHandle, sensorConfiguration, (byte)sensorOutputNumber);
+            dll.Set_Sensor_Configuration(_deviceHandle, sensorConfiguration, (byte)sensorOutputNumber);
         }
 
         public void SetLoadSwitch(int sensorOutputNumber, int loadSwitch)
         {
             OpenPort();
-            dll.Set_Load_Switch((IntPtr)_deviceHandle, loadSwitch, (byte)sensorOutputNumber);
+            dll.Set_Load_Switch(_deviceHandle, loadSwitch, (byte)sensorOutputNumber);
         }
 
         public override void SetProfileXSamplingRate(int sensorOutputNumber, int adcConfiguration)
@@ -866,19 +866,19 @@ namespace ALDEVIA.DeviceCommunication
             // gain 2 and rate 5 give (2 << 4) + 5 = 37. The gain is read first so that changing
             // the rate does not clear it.
             int valueToSend = (GetProfileXGain(sensorOutputNumber) << 4) + adcConfiguration;
-            dll.Set_ADC_Configuration2((IntPtr)_deviceHandle, valueToSend, (byte)sensorOutputNumber);
+            dll.Set_ADC_Configuration2(_deviceHandle, valueToSend, (byte)sensorOutputNumber);
         }
 
         public void SetAverageSetting(int sensorOutputNumber, int averageSetting)
         {
             OpenPort();
-            dll.Set_Average_Setting((IntPtr)_deviceHandle, averageSetting, (byte)sensorOutputNumber);
+            dll.Set_Average_Setting(_deviceHandle, averageSetting, (byte)sensorOutputNumber);
         }
 
         public override string GetHardwareVersion()
         {
             OpenPort();
-            return dll.Get_Hardware_Version((IntPtr)_deviceHandle);
+            return dll.Get_Hardware_Version(_deviceHandle);
         }
 
         /// <summary>
@@ -892,7 +892,7 @@ namespace ALDEVIA.DeviceCommunication
             // "0" counts as active.
             for (int attempt = 0; attempt < 5; attempt++)
             {
-                response = dll.Slave_Activity_Inquiry((IntPtr)_deviceHandle);
+                response = dll.Slave_Activity_Inquiry(_deviceHandle);
                 if (response == "0")
                 {
                     break;
@@ -917,21 +917,21 @@ namespace ALDEVIA.DeviceCommunication
             LoadingPoint loadingPoint = new LoadingPoint();
             uint adcValue = 0;
             float load = 0f;
-            int decimalPoint = int.Parse(dll.Get_Decimal_Point((IntPtr)_deviceHandle, (byte)profileNumber));
+            int decimalPoint = int.Parse(dll.Get_Decimal_Point(_deviceHandle, (byte)profileNumber));
             string response;
 
             // Tension point 0 is read from the offset value, not from a loading point slot.
             if (calibrationPoint == 0 && direction == CalibrationDirections.Positive)
             {
-                response = dll.Get_Offset_Value((IntPtr)_deviceHandle, (byte)profileNumber);
+                response = dll.Get_Offset_Value(_deviceHandle, (byte)profileNumber);
             }
             else
             {
-                response = dll.Get_Loading_Point((IntPtr)_deviceHandle, calibrationPoint, (byte)profileNumber, 0);
+                response = dll.Get_Loading_Point(_deviceHandle, calibrationPoint, (byte)profileNumber, 0);
             }
             uint.TryParse(response, out adcValue);
 
-            response = dll.Get_Load_of_Loading_Point((IntPtr)_deviceHandle, calibrationPoint, (byte)profileNumber);
+            response = dll.Get_Load_of_Loading_Point(_deviceHandle, calibrationPoint, (byte)profileNumber);
             // The board sends the load as digits with no separator. Example: "12500" with 3
             // decimals becomes "12.500". A reply shorter than the decimal count is parsed
             // unchanged.
@@ -953,7 +953,7 @@ namespace ALDEVIA.DeviceCommunication
         public uint GetLoadingPointValue(int profileNumber, int calibrationPoint)
         {
             OpenPort();
-            string response = dll.Get_Loading_Point((IntPtr)_deviceHandle, calibrationPoint, (byte)profileNumber, 0);
+            string response = dll.Get_Loading_Point(_deviceHandle, calibrationPoint, (byte)profileNumber, 0);
             uint value = 0;
             uint.TryParse(response, out value);
             return value;
@@ -997,12 +997,12 @@ namespace ALDEVIA.DeviceCommunication
         //table point, so in case the calibration is canceled we can restore it.
         internal SetCommandResult SetLoadingPoint(int profileNumber, LoadingPoint loadingPoint)
         {
-            string valueAdc = dll.Set_Loading_Point((IntPtr)_deviceHandle, loadingPoint.PointIndex, (byte)profileNumber);
+            string valueAdc = dll.Set_Loading_Point(_deviceHandle, loadingPoint.PointIndex, (byte)profileNumber);
 
             int decimalPoint = GetDecimalPoint((byte)profileNumber);
 
             string valueLoad = dll.Set_Load_of_Loading_Point(
-                (IntPtr)_deviceHandle,
+                _deviceHandle,
                 loadingPoint.PointIndex,
                 (int)Math.Round(loadingPoint.Load * Math.Pow(10, decimalPoint)),
                 (byte)profileNumber);
@@ -1034,7 +1034,7 @@ namespace ALDEVIA.DeviceCommunication
             // Text that does not parse sends 0.
             int.TryParse(serialNumber, out serialNumberInt);
 
-            dll.Set_Sensor_Identification_Number((IntPtr)_deviceHandle, serialNumberInt, (byte)(profileNumberToUse));
+            dll.Set_Sensor_Identification_Number(_deviceHandle, serialNumberInt, (byte)(profileNumberToUse));
         }
 
         public int GetProfileXNumberOfLoadingPoints(int sensorOutputNumber)
@@ -1043,7 +1043,7 @@ namespace ALDEVIA.DeviceCommunication
 
             int value = 0;
 
-            int.TryParse(dll.Get_Number_of_Loading_Points((IntPtr)_deviceHandle, (byte)0), out value);
+            int.TryParse(dll.Get_Number_of_Loading_Points(_deviceHandle, (byte)0), out value);
 
             // Always reads output 0, whatever output is passed. A failed read returns 1.
             return value + 1;
@@ -1094,7 +1094,7 @@ namespace ALDEVIA.DeviceCommunication
         /// <returns></returns>
         public UnitsOfMeasure GetProfileXUnitOfMeasure(int profileNumber)
         {
-            string value = dll.Get_Unit_Code((IntPtr)_deviceHandle, (byte)profileNumber);
+            string value = dll.Get_Unit_Code(_deviceHandle, (byte)profileNumber);
 
             int valueInt = 0;
             // A failed read gives enum value 0.
@@ -1110,7 +1110,7 @@ namespace ALDEVIA.DeviceCommunication
         /// <param name="unitOfMeasure"></param>
         public void SetProfileXUnitOfMeasure(int profileNumber, UnitsOfMeasure unitOfMeasure)
         {
-            string value = dll.Set_Unit_Code((IntPtr)_deviceHandle, (int)unitOfMeasure, (byte)profileNumber);
+            string value = dll.Set_Unit_Code(_deviceHandle, (int)unitOfMeasure, (byte)profileNumber);
 
             int test = 0;
             if (!int.TryParse(value, out test))
@@ -1122,12 +1122,12 @@ namespace ALDEVIA.DeviceCommunication
         public void SetProfileXNumberOfLoadingPoints(int profileNumber, int numberOfLoadingPoints)
         {
             // Stored minus one, to match the +1 applied when reading the count.
-            dll.Set_Number_of_Loading_Points((IntPtr)_deviceHandle, numberOfLoadingPoints - 1, (byte)profileNumber);
+            dll.Set_Number_of_Loading_Points(_deviceHandle, numberOfLoadingPoints - 1, (byte)profileNumber);
         }
 
         public void SetProfileXLoadingPointValue(int profileNumber, int loadingPoint, uint value)
         {
-            dll.Set_Zero_Correction((IntPtr)_deviceHandle, loadingPoint, (int)value, (byte)0, 0);
+            dll.Set_Zero_Correction(_deviceHandle, loadingPoint, (int)value, (byte)0, 0);
         }
 
         public override List<int> GetAvailableBaudRates()
@@ -1138,7 +1138,7 @@ namespace ALDEVIA.DeviceCommunication
 
         public override void SetProfileXSensorSerialNumber(int profileNumber, uint serialNumber)
         {
-            dll.Set_Sensor_Identification_Number((IntPtr)_deviceHandle, (int)serialNumber, (byte)(profileNumber));
+            dll.Set_Sensor_Identification_Number(_deviceHandle, (int)serialNumber, (byte)(profileNumber));
         }
 
         #region Retrievals
@@ -1160,7 +1160,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             // CachedBoardType is set only by GetBoardType, so that method must have run on this
             // object before streaming.
-            return dll.Fast_Data_Request((IntPtr)_deviceHandle, (byte)0, (byte)0, CachedBoardType, SamplingRateForStream, FirmwareVersionForTest, (byte)profile);
+            return dll.Fast_Data_Request(_deviceHandle, (byte)0, (byte)0, CachedBoardType, SamplingRateForStream, FirmwareVersionForTest, (byte)profile);
         }
 
         #endregion Retrievals
@@ -1181,7 +1181,7 @@ namespace ALDEVIA.DeviceCommunication
 
             int valueToSend = bitSettingsMinus2 + previousSamplingRate;
 
-            dll.Set_ADC_Configuration2((IntPtr)_deviceHandle, valueToSend, (byte)(profile));
+            dll.Set_ADC_Configuration2(_deviceHandle, valueToSend, (byte)(profile));
         }
 
         /// <summary>
@@ -1191,7 +1191,7 @@ namespace ALDEVIA.DeviceCommunication
         /// <param name="profile"></param>
         public int GetProfileXGain(int profile)
         {
-            string value = dll.Get_ADC_PGA_Setting((IntPtr)_deviceHandle, (byte)(profile));
+            string value = dll.Get_ADC_PGA_Setting(_deviceHandle, (byte)(profile));
 
             int valueInt = 0;
             int.TryParse(value, out valueInt);
@@ -1202,7 +1202,7 @@ namespace ALDEVIA.DeviceCommunication
         public byte[] ReadEEPROMAddress(byte address)
         {
 
-            dll.Read_EEPROM_Register((IntPtr)_deviceHandle, address);
+            dll.Read_EEPROM_Register(_deviceHandle, address);
             // Low byte first.
             return new byte[] { dll.DataLowByte, dll.DataHighByte };
         }
@@ -1214,7 +1214,7 @@ namespace ALDEVIA.DeviceCommunication
         /// <returns></returns>
         public override int GetProfileXNumberOfDirections(int profile)
         {
-            string value = dll.Get_Direction((IntPtr)_deviceHandle, (byte)profile);
+            string value = dll.Get_Direction(_deviceHandle, (byte)profile);
 
             // TryParse sets the value to 0 on failure, so this starting value of 1 is not kept.
             int valueInt = 1;
@@ -1238,7 +1238,7 @@ namespace ALDEVIA.DeviceCommunication
 
         public int GetProfileXAnalogVoltageOutput(int profile)
         {
-            string value = dll.Get_Analog_Voltage_Output((IntPtr)_deviceHandle, (byte)profile);
+            string value = dll.Get_Analog_Voltage_Output(_deviceHandle, (byte)profile);
 
             int valueInt = 0;
             int.TryParse(value, out valueInt);
@@ -1259,7 +1259,7 @@ namespace ALDEVIA.DeviceCommunication
                 // the port is later closed and reopened.
                 if (_firmwareVersion == null)
                 {
-                    _firmwareVersion = dll.Get_Firmware_Version((IntPtr)_deviceHandle);
+                    _firmwareVersion = dll.Get_Firmware_Version(_deviceHandle);
                 }
 
                 return _firmwareVersion;
