@@ -28,7 +28,7 @@ namespace ALDEVIA.Devices
       /// </summary>
       public bool DACOutputIsEnabled()
       {
-         return ((((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetDACOutputState() == 1);
+         return ((DCI as IFirmwareVersion2CommunicationInterface).GetDACOutputState() == 1);
       }
 
       /// <summary>
@@ -37,12 +37,12 @@ namespace ALDEVIA.Devices
       /// </summary>
       public string GetChannelXDACOutputRange(int channel, CommonLookUpTable lut)
       {
-         return lut.DetermineValueFromKey((((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetProfileXDACOutputRange(channel));
+         return lut.DetermineValueFromKey((DCI as IFirmwareVersion2CommunicationInterface).GetProfileXDACOutputRange(channel));
       }
 
       public string GetProfileXDACOutputRange(int profile, CommonLookUpTable lut)
       {
-         return lut.DetermineValueFromKey((((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetProfileXDACOutputRange(profile));
+         return lut.DetermineValueFromKey((DCI as IFirmwareVersion2CommunicationInterface).GetProfileXDACOutputRange(profile));
       }
 
       /// <summary>
@@ -52,7 +52,7 @@ namespace ALDEVIA.Devices
       public void SetChannelXDACOutputRange(int channel, int profile, string outputRange, CommonLookUpTable lut)
       {
          int DACOutputRange = lut.DetermineKeyFromValue(outputRange);
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetProfileXDACOutputRange(profile, DACOutputRange);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetProfileXDACOutputRange(profile, DACOutputRange);
          this.ChannelXDACOutputRangeChanged?.Invoke(this, new ChannelXDACOutputRangeChangedEventArgs() { ChannelNumber = channel });
       }
 
@@ -62,7 +62,7 @@ namespace ALDEVIA.Devices
       /// </summary>
       public void SetDACOutputState(int state)
       {
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetDACOutputState(state);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetDACOutputState(state);
          this.DACOutputStateChanged?.Invoke(this, new EventArgs());
       }
 
@@ -73,7 +73,7 @@ namespace ALDEVIA.Devices
       public void SetProfileXDACOutputRange(int profile, string outputRange, CommonLookUpTable lut)
       {
          int DACOutputRange = lut.DetermineKeyFromValue(outputRange);
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetProfileXDACOutputRange(profile, DACOutputRange);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetProfileXDACOutputRange(profile, DACOutputRange);
       }
    }
 }

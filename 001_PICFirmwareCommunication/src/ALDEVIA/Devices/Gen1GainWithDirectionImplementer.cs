@@ -21,12 +21,12 @@ namespace ALDEVIA.Devices
 
       public string GetChannelXDirectionXGain(int channelNumber, CalibrationDirections direction, CommonLookUpTable lut)
       {
-         return lut.DetermineValueFromKey((int)(((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetProfileXDirectionXGain(channelNumber, (int)direction));
+         return lut.DetermineValueFromKey((int)(DCI as IFirmwareVersion2CommunicationInterface).GetProfileXDirectionXGain(channelNumber, (int)direction));
       }
 
       public string GetProfileXDirectionXGain(int profileNumber, CalibrationDirections direction, CommonLookUpTable lut)
       {
-         return lut.DetermineValueFromKey((int)(((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetProfileXDirectionXGain(profileNumber, (int)direction));
+         return lut.DetermineValueFromKey((int)(DCI as IFirmwareVersion2CommunicationInterface).GetProfileXDirectionXGain(profileNumber, (int)direction));
       }
 
       /// <summary>
@@ -35,13 +35,13 @@ namespace ALDEVIA.Devices
       public void SetChannelXDirectionXGain(int channelNumber, CalibrationDirections direction, string value, CommonLookUpTable lut)
       {
          int keyValue = lut.DetermineKeyFromValue(value);
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetProfileXDirectionXGain(channelNumber, (int)direction, (uint)keyValue);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetProfileXDirectionXGain(channelNumber, (int)direction, (uint)keyValue);
       }
 
       public void SetProfileXDirectionXGain(int profileNumber, CalibrationDirections direction, string value, CommonLookUpTable lut)
       {
          int keyValue = lut.DetermineKeyFromValue(value);
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetProfileXDirectionXGain(profileNumber, (int)direction, (uint)keyValue);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetProfileXDirectionXGain(profileNumber, (int)direction, (uint)keyValue);
       }
    }
 }

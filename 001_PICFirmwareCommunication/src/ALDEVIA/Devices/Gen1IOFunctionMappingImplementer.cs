@@ -25,7 +25,7 @@ namespace ALDEVIA.Devices
 
       public string GetIOFunctionForIONumber(int ioNumber, CommonLookUpTable lut)
       {
-         int result = (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GDDIF(ioNumber);
+         int result = (DCI as IFirmwareVersion2CommunicationInterface).GDDIF(ioNumber);
          return lut.DetermineValueFromKey(result);
       }
 
@@ -35,7 +35,7 @@ namespace ALDEVIA.Devices
       /// </summary>
       public void SetIOFunction(int ioNumber, string functionName, CommonLookUpTable lut)
       {
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SDDIF(ioNumber, lut.DetermineKeyFromValue(functionName));
+         (DCI as IFirmwareVersion2CommunicationInterface).SDDIF(ioNumber, lut.DetermineKeyFromValue(functionName));
          IOFunctionMappingChanged?.Invoke(this, new IOFunctionMappingChangedEventArgs() { IONumber = ioNumber });
       }
    }

@@ -19,7 +19,7 @@ namespace ALDEVIA.Devices
       }
       public string GetChannelXEncoderSamplingRate(int channelNumber, CommonLookUpTable lut)
       {
-         int hexResult = (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetProfileXEncoderSamplingRate(channelNumber);
+         int hexResult = (DCI as IFirmwareVersion2CommunicationInterface).GetProfileXEncoderSamplingRate(channelNumber);
          return lut.DetermineValueFromKey(hexResult);
       }
 
@@ -34,12 +34,12 @@ namespace ALDEVIA.Devices
       /// </summary>
       public EncoderReadingModel GetRPMandAngle(CommonLookUpTable lut)
       {
-         int profileXSamplingRate = (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetProfileXEncoderSamplingRate(0);
+         int profileXSamplingRate = (DCI as IFirmwareVersion2CommunicationInterface).GetProfileXEncoderSamplingRate(0);
          int samplingRate = int.Parse(lut.DetermineValueFromKey(profileXSamplingRate));
 
-         int encoderPPR = (int)(((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetProfileXEncoderPPR(0);
+         int encoderPPR = (int)(DCI as IFirmwareVersion2CommunicationInterface).GetProfileXEncoderPPR(0);
 
-         byte[] encoderReading = (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetChannelXEncoderReading(0);
+         byte[] encoderReading = (DCI as IFirmwareVersion2CommunicationInterface).GetChannelXEncoderReading(0);
 
          // The reading is four bytes: the first two hold the previous count and the last two the
          // current count.
@@ -79,7 +79,7 @@ namespace ALDEVIA.Devices
       public void SetChannelXEncoderSamplingRate(int channelNumber, string samplingRate, CommonLookUpTable lut)
       {
          int value = lut.DetermineKeyFromValue(samplingRate);
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetProfileXEncoderSamplingRate(channelNumber, value);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetProfileXEncoderSamplingRate(channelNumber, value);
       }
    }
 }

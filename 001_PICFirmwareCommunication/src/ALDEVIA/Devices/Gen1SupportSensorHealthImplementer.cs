@@ -15,7 +15,7 @@ namespace ALDEVIA.Devices
       public string GetChannelXSensorHealth(int channelNumber)
       {
          // Use the excitation current to determine the errors...
-         uint excitationTemp = (((DeviceCommunicationInterface)DCI) as FirmwareVersion2CommunicationInterface).GetDeviceChannelExcitationCurrent(channelNumber);
+         uint excitationTemp = (DCI as FirmwareVersion2CommunicationInterface).GetDeviceChannelExcitationCurrent(channelNumber);
          // Below 1130 is treated as an open circuit and above 1690 as a short; both bounds
          // themselves count as in range.
          if (excitationTemp < 1130)

@@ -22,14 +22,14 @@ namespace ALDEVIA.Devices
 
       public string GetShuntValue(CommonLookUpTable lut)
       {
-         int hexResult = (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetDeviceChannelShuntSwitch();
+         int hexResult = (DCI as IFirmwareVersion2CommunicationInterface).GetDeviceChannelShuntSwitch();
          return lut.DetermineValueFromKey(hexResult);
       }
 
       public void SetShuntValue(string shuntValue, CommonLookUpTable lut)
       {
          int hexResult = lut.DetermineKeyFromValue(shuntValue);
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetDeviceChannelShuntSwitch(hexResult);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetDeviceChannelShuntSwitch(hexResult);
       }
    }
 }

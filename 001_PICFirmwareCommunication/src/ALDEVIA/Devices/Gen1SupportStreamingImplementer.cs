@@ -33,13 +33,13 @@ namespace ALDEVIA.Devices
 
       public object GetStreamingData(object[] args = null)
       {
-         return (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).ReadBufferData();
+         return (DCI as IFirmwareVersion2CommunicationInterface).ReadBufferData();
       }
 
       public StreamDataPoint[] GetStreamingDataConverted(object[] args = null)
       {
          // The timestamp is the local time at read, not at acquisition.
-         Tuple<string, byte[]> inputItem = new Tuple<string, byte[]>(DateTime.Now.ToString(), (byte[])(((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).ReadBufferData());
+         Tuple<string, byte[]> inputItem = new Tuple<string, byte[]>(DateTime.Now.ToString(), (byte[])(DCI as IFirmwareVersion2CommunicationInterface).ReadBufferData());
 
          // Requires a prior PreStreamingOperations call; otherwise streamDataConverter is null and
          // this throws.
@@ -48,7 +48,7 @@ namespace ALDEVIA.Devices
 
       public void PostStreamingOperations(object[] arg = null)
       {
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).RunPostStreamingOperations();
+         (DCI as IFirmwareVersion2CommunicationInterface).RunPostStreamingOperations();
          streamDataConverter = null;
       }
 
@@ -58,7 +58,7 @@ namespace ALDEVIA.Devices
       /// </summary>
       public void PostStreamingOperations(ref byte[] remainingStreamData)
       {
-         byte[] processedData = (byte[])(((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).RunPostStreamingOperations();
+         byte[] processedData = (byte[])(DCI as IFirmwareVersion2CommunicationInterface).RunPostStreamingOperations();
          if (processedData == null)
          {
             processedData = new byte[0];
@@ -74,7 +74,7 @@ namespace ALDEVIA.Devices
       /// </summary>
       public void PreStreamingOperations(object[] args = null)
       {
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).RunPreStreamingOperations();
+         (DCI as IFirmwareVersion2CommunicationInterface).RunPreStreamingOperations();
          if (pm.SamplingRate == lastSamplingRate)
          {
             streamDataConverter = new USB225MaxSPSStreamDataConverter(pm.ADCConversionService, 3, true);
@@ -97,7 +97,7 @@ namespace ALDEVIA.Devices
 
       public async Task PreStreamingOperationsAsync(object[] args = null)
       {
-         await (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).RunPreStreamingOperationsAsync();
+         await (DCI as IFirmwareVersion2CommunicationInterface).RunPreStreamingOperationsAsync();
 
          if (pm.SamplingRate == lastSamplingRate)
          {

@@ -25,7 +25,7 @@ namespace ALDEVIA.Devices
 
       public bool GetAutoTEDS()
       {
-         return (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetAutoTeds() == 1;
+         return (DCI as IFirmwareVersion2CommunicationInterface).GetAutoTeds() == 1;
       }
 
       /// <summary>
@@ -51,7 +51,7 @@ namespace ALDEVIA.Devices
       {
          uint value = 0;
          // Reads 6 bits starting at bit 74 of the checksum-free view; a failed parse leaves 0.
-         uint.TryParse((((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).BitsToInteger(TedsBitArrayNoChecksum, 74, 6).ToString(), out value);
+         uint.TryParse((DCI as IFirmwareVersion2CommunicationInterface).BitsToInteger(TedsBitArrayNoChecksum, 74, 6).ToString(), out value);
          return value;
       }
 
@@ -60,19 +60,19 @@ namespace ALDEVIA.Devices
          double value = 0;
          // Reads a 32-bit single starting at bit 112 of the checksum-free view; a failed parse
          // leaves 0.
-         double.TryParse((((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).BitsToSingle(TedsBitArrayNoChecksum, 112, 32).ToString(), out value);
+         double.TryParse((DCI as IFirmwareVersion2CommunicationInterface).BitsToSingle(TedsBitArrayNoChecksum, 112, 32).ToString(), out value);
          return value;
       }
 
       public string GetTEDSSerialNumber()
       {
          // Reads 24 bits starting at bit 40 of the checksum-free view.
-         return (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).BitsToInteger(TedsBitArrayNoChecksum, 40, 24).ToString();
+         return (DCI as IFirmwareVersion2CommunicationInterface).BitsToInteger(TedsBitArrayNoChecksum, 40, 24).ToString();
       }
 
       public int GetTEDSTemplate()
       {
-         return (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetTedsTemplate();
+         return (DCI as IFirmwareVersion2CommunicationInterface).GetTedsTemplate();
       }
 
       /// <summary>
@@ -120,31 +120,31 @@ namespace ALDEVIA.Devices
       /// </summary>
       public void SetAllTEDSData(IDigitalCharacteristicImplementer digitalAttributeBase, Action SetupTEDSIfAvailable)
       {
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetAllTedsData();
+         (DCI as IFirmwareVersion2CommunicationInterface).SetAllTedsData();
          (digitalAttributeBase as Gen1DigitalCharacteristicImplementer).InitializeAllProfileCalibrationModels();
          SetupTEDSIfAvailable();
       }
 
       public void SetAutoTEDS(bool isSet, Action SetupTEDSIfAvailable, IDigitalCharacteristicImplementer digitalAttributeBase)
       {
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetAutoTeds(isSet ? 1 : 0);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetAutoTeds(isSet ? 1 : 0);
       }
 
       public void SetTEDSData(byte pageNumber, byte blockNumber, byte[] data)
       {
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetTedsData(pageNumber, blockNumber, data);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetTedsData(pageNumber, blockNumber, data);
       }
 
       public bool TEDSIsConnected()
       {
-         return (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).TedsIsConnected();
+         return (DCI as IFirmwareVersion2CommunicationInterface).TedsIsConnected();
       }
 
       public byte[] GetTEDSLaser()
       {
          // Returns an empty array rather than null when the interface is not the concrete firmware
          // type.
-         return (((DeviceCommunicationInterface)DCI) as FirmwareVersion2CommunicationInterface)?.GetTEDSLaser() ?? new byte[] { };
+         return (DCI as FirmwareVersion2CommunicationInterface)?.GetTEDSLaser() ?? new byte[] { };
       }
 
       /// <summary>
@@ -211,7 +211,7 @@ namespace ALDEVIA.Devices
       private void GetTEDSPageGen1(byte pageNumber, int HighAddress, int LowAddressStart, int LowAddressEnd)
       {
          int i, arraycounter;
-         byte[] tedsData = (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetTedsData(0, pageNumber);
+         byte[] tedsData = (DCI as IFirmwareVersion2CommunicationInterface).GetTedsData(0, pageNumber);
          arraycounter = LowAddressStart;
          // From 0x20 on, an even multiple of 0x20 starts at page offset 0 and anything else at 16;
          // for 0x30, 0x30 % 0x20 = 16, so bytes 16-31 are used.
@@ -294,12 +294,12 @@ namespace ALDEVIA.Devices
 
       public bool GetAutoTEDSV1()
       {
-         return (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).GetAutoTedsV1() == 1;
+         return (DCI as IFirmwareVersion2CommunicationInterface).GetAutoTedsV1() == 1;
       }
 
       public void SetAutoTEDSV1(bool isSet, Action setupTEDSIfAvailable, IDigitalCharacteristicImplementer digitalAttributeBase)
       {
-         (((DeviceCommunicationInterface)DCI) as IFirmwareVersion2CommunicationInterface).SetAutoTedsV1(isSet ? 1 : 0);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetAutoTedsV1(isSet ? 1 : 0);
       }
    }
 }
