@@ -167,7 +167,7 @@ namespace ALDEVIA.Devices
             // kept and key 1, the byte written is 0xE1.
             valueToWrite += 0x01;//1
 
-            ((IGen0USBDeviceCommunicationInterface)DCI).SetDigitalComponents(profileNumber, 0x05, 0x00, (byte) valueToWrite);
+            ((IGen0USBDeviceCommunicationInterface)DCI).SetDigitalComponents(profileNumber, 0x05, 0x00, valueToWrite);
         }
 
         /// <summary>

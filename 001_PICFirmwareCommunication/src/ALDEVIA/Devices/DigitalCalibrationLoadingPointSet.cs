@@ -52,7 +52,7 @@ namespace ALDEVIA.Devices
         /// <summary>
         /// Offset is the Positive point with index 0; null when that index is absent.
         /// </summary>
-        public LoadingPoint PositiveDirectionOffset => DigitalCalibrationPoints.Where(x => x.PointIndex == (int)0 && x.Direction == CalibrationDirections.Positive).FirstOrDefault();
+        public LoadingPoint PositiveDirectionOffset => DigitalCalibrationPoints.Where(x => x.PointIndex == 0 && x.Direction == CalibrationDirections.Positive).FirstOrDefault();
 
         /// <summary>
         /// Unlike the positive offset, this takes the lowest-indexed Negative point, whatever its

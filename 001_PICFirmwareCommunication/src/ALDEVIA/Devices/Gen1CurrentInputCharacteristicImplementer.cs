@@ -37,7 +37,7 @@ namespace ALDEVIA.Devices
             if (keyToWrite != null)
             {
                 var dciToUse = DCI as IFirmwareVersion2CommunicationInterface;
-                dciToUse.SetProfileXCurrentInput(profileNUmber, (int)keyToWrite);
+                dciToUse.SetProfileXCurrentInput(profileNUmber, keyToWrite);
                 // The cache is updated only after the device write, so it matches what was sent.
                 GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profileNUmber).CurrentInput = value;
             }

@@ -259,7 +259,7 @@ namespace ALDEVIA.Devices
                         packetArray = GetPacketArray(dataQ.Dequeue(), remainder, currentArray, ref timeStamp, true, ref adcIndex);
                     }
 
-                    total = (int)packetArray.Length / packetSize;
+                    total = packetArray.Length / packetSize;
                     remainder = packetArray.Length % packetSize;
                     if (total > 0)
                     {

@@ -47,7 +47,7 @@ namespace ALDEVIA.Services.StreamingServices.Gen1StreamDataConverter.IHH505Strea
             ConversionService.FullScaleLoadDirection1 = Preamble.SensorLoadingPoints[numberOfLoadingPoints - 1];
             // Calibration ADC values are stored with 8 extra low bits. Shifting right by 8 brings
             // them down to the sampled ADC scale; for example, 0x123400 becomes 0x1234.
-            ConversionService.OffsetValueDirection1 = (uint)Preamble.SensorADCCalibrationValues[0] >> 8;
+            ConversionService.OffsetValueDirection1 = Preamble.SensorADCCalibrationValues[0] >> 8;
             ConversionService.FullScaleValueDirection1 = Preamble.SensorADCCalibrationValues[numberOfLoadingPoints - 1] >> 8;
             // A value of 1 here enables the second direction. This needs at least 2N loading
             // points and 2N calibration values.
@@ -59,7 +59,7 @@ namespace ALDEVIA.Services.StreamingServices.Gen1StreamDataConverter.IHH505Strea
                 // Direction 2 loads the opposite way, so its full-scale load is stored as a
                 // negative number.
                 ConversionService.FullScaleLoadDirection2 = -ConversionService.FullScaleLoadDirection2;
-                ConversionService.OffsetValueDirection2 = (uint)Preamble.SensorADCCalibrationValues[numberOfLoadingPoints] >> 8;
+                ConversionService.OffsetValueDirection2 = Preamble.SensorADCCalibrationValues[numberOfLoadingPoints] >> 8;
                 ConversionService.FullScaleValueDirection2 = Preamble.SensorADCCalibrationValues[numberOfLoadingPoints * 2 - 1] >> 8;
                 ConversionService.MultipleDirections = true;
             }
