@@ -51,8 +51,7 @@ namespace PICFirmwareCommunication
             // InvalidPacket just as a getter does.
             var readResult = ReadCommand(deviceHandle, command, out readBuffer, out int bytesRead);
             var packetValidity = EnsurePacketValidity(readBuffer);
-            var result = StatusCodeGenerator(readResult, packetValidity, command, bytesRead);
-            return result;
+            return StatusCodeGenerator(readResult, packetValidity, command, bytesRead);
         }
 
         /// <summary>
@@ -865,8 +864,7 @@ namespace PICFirmwareCommunication
             bytesRead = 0;
             // FTRead blocks until ReceiveSize bytes arrive or the 100 ms read timeout set at open
             // expires, whichever comes first.
-            var result = FTD2XX.FTRead(deviceHandle, buffer, command.ReceiveSize, ref bytesRead);
-            return result;
+            return FTD2XX.FTRead(deviceHandle, buffer, command.ReceiveSize, ref bytesRead);
         }
 
         /// <summary>
@@ -877,8 +875,7 @@ namespace PICFirmwareCommunication
         {
             var commandArray = src.ToByteArray();
             int temp = 0;
-            var result = FTD2XX.FTWrite(deviceHandle, src.SendSize, commandArray, ref temp);
-            return result;
+            return FTD2XX.FTWrite(deviceHandle, src.SendSize, commandArray, ref temp);
         }
 
         /// <summary>
@@ -940,8 +937,7 @@ namespace PICFirmwareCommunication
         /// </summary>
         public StatusCode CloseDeviceConnection(IntPtr deviceHandle)
         {
-            var result = FTD2XX.FTClose(deviceHandle);
-            return StatusCodeGenerator(result);
+            return StatusCodeGenerator(FTD2XX.FTClose(deviceHandle));
         }
 
         /// <summary>
@@ -950,8 +946,7 @@ namespace PICFirmwareCommunication
         public StatusCode GetComPortNumber(IntPtr deviceHandle,out int number)
         {
             number = 0;
-            var result = FTD2XX.FT_GetComPortNumber(deviceHandle, ref number);
-            return StatusCodeGenerator(result);
+            return StatusCodeGenerator(FTD2XX.FT_GetComPortNumber(deviceHandle, ref number));
         }
 
         private int BUFFER_SIZE = 1024;

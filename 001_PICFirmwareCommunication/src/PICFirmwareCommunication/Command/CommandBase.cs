@@ -187,8 +187,7 @@ namespace PICFirmwareCommunication.Command
             byte _commandHighByte = byte.Parse(commandHighHex, NumberStyles.HexNumber);
             byte _commandLowByte = byte.Parse(commandLowHex, NumberStyles.HexNumber);
 
-            byte[] commandHighAndLow = new byte[] { _commandHighByte, _commandLowByte, };
-            return commandHighAndLow;
+            return new byte[] { _commandHighByte, _commandLowByte, };
         }
 
         /// <summary>

@@ -148,8 +148,7 @@ namespace PICFirmwareCommunication.QIACommandSet
             string _high = _commandHigh.ToString("X2");
             string _low = _commandLow.ToString("X2");
 
-            byte[] command = new byte[] { byte.Parse(_high, System.Globalization.NumberStyles.HexNumber), byte.Parse(_low, System.Globalization.NumberStyles.HexNumber) };
-            return command;
+            return new byte[] { byte.Parse(_high, System.Globalization.NumberStyles.HexNumber), byte.Parse(_low, System.Globalization.NumberStyles.HexNumber) };
         }
 
         /// <summary>

@@ -22,8 +22,7 @@ namespace PICFirmwareCommunication.UtilityClasses
         /// </summary>
         public static T SafeConvertLocalized<T>(object value)
         {            
-            var output = (T)Convert.ChangeType(value, typeof(T), CultureInfo.InvariantCulture);            
-            return output;
+            return (T)Convert.ChangeType(value, typeof(T), CultureInfo.InvariantCulture);
         }
 
         private static int DEFAULT_INT { get; } = -1;
