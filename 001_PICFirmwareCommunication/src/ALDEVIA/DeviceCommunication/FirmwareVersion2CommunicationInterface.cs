@@ -1302,8 +1302,7 @@ namespace ALDEVIA.DeviceCommunication
             commandExecutionService.ExecuteCommand(command, out returnValue);
             // The direct cast requires the response to be boxed as uint and throws for any other
             // type.
-            DACCalibrationPoint returnPoint = new DACCalibrationPoint() { PointIndex = loadingPoint, BitCount = (uint)returnValue, Direction = direction };
-            return returnPoint;
+            return new DACCalibrationPoint() { PointIndex = loadingPoint, BitCount = (uint)returnValue, Direction = direction };
         }
 
         /// <summary>
@@ -1446,8 +1445,7 @@ namespace ALDEVIA.DeviceCommunication
         public override System.Collections.Generic.List<int> GetAvailableBaudRates()
         {
                  // A new list is returned on every call, with the fastest rate first.
-                 var newList = new System.Collections.Generic.List<int>() { 2000000, 1000000, 320000, 115200 };
-            return newList;
+            return new System.Collections.Generic.List<int>() { 2000000, 1000000, 320000, 115200 };
         }
 
         public override int GetProfileXNumberOfDirections(int profileNumber)

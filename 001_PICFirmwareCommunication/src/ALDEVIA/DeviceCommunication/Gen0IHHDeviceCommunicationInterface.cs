@@ -42,8 +42,7 @@ namespace ALDEVIA.DeviceCommunication
 
         public override Device CreateDeviceType(string modelNumber, string serialNumber)
         {
-            Device device = DetermineDevice(modelNumber, serialNumber);
-            return device;
+            return DetermineDevice(modelNumber, serialNumber);
         }
 
         private Device DetermineDevice(string ModelNumber, string serialNumber)
@@ -327,8 +326,7 @@ namespace ALDEVIA.DeviceCommunication
 
         internal override string GetDeviceModelNumber()
         {
-            string retVal = GetBoardType();
-            return retVal;
+            return GetBoardType();
         }
 
         public int GetProfileXNumberOfLoadingPoints(int sensorOutputNumber)

@@ -59,8 +59,7 @@ namespace ALDEVIA.Devices
         /// </summary>
         protected override string GetFirmwareVersionPatchOrNoPatch()
         {
-            var firmwareVersionWithPatch = ((IFirmwareVersion2CommunicationInterface)this.DCI).GetFirmwareVersionWithPatch();
-            return firmwareVersionWithPatch;
+            return ((IFirmwareVersion2CommunicationInterface)this.DCI).GetFirmwareVersionWithPatch();
         }
 
         public uint GetProfileXDirectionXOffset(int profileNumber, CalibrationDirections direction)

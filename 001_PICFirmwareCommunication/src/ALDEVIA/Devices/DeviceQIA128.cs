@@ -347,8 +347,7 @@ namespace ALDEVIA.Devices
             double t42 = -40.0;
             double slope2 = 0.28;
             double N = t82 - (top - temp) / slope;
-            double TInLineRange = t42 + (N - t50) / (slope2);
-            return TInLineRange;
+            return t42 + (N - t50) / (slope2);
         }
 
         /// <summary>
