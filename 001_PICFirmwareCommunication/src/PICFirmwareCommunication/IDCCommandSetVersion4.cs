@@ -818,11 +818,11 @@ namespace PICFirmwareCommunication
 
         public StatusCode GetChannelXPhysicallyAppliedLoadAtPointX(IntPtr deviceHandle, byte channelNumber, byte pointX, out uint appliedLoad)
         {
-            var getPAdVatX = new GetChannelXPhysicallyAppliedLoadAtPointXCommand();
-            getPAdVatX.Profile = channelNumber;
-            getPAdVatX.CalibrationPoint = pointX;
+            var getPhysicallyAppliedLoadCommand = new GetChannelXPhysicallyAppliedLoadAtPointXCommand();
+            getPhysicallyAppliedLoadCommand.Profile = channelNumber;
+            getPhysicallyAppliedLoadCommand.CalibrationPoint = pointX;
             object dataValue = 0;
-            var result = ExecuteCommand(deviceHandle, getPAdVatX, out dataValue);
+            var result = ExecuteCommand(deviceHandle, getPhysicallyAppliedLoadCommand, out dataValue);
             appliedLoad = ConvertReturnValue<uint>(dataValue);
             return result;
         }
