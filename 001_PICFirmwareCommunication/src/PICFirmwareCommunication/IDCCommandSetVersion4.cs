@@ -214,11 +214,11 @@ namespace PICFirmwareCommunication
         /// </summary>
         public StatusCode GetChannelXDirectionXOffset(IntPtr deviceHandle, byte channelNumber, byte direction, out uint offset)
         {
-            var setProfileXDirectionXOffset = new GetChannelXDirectionXOffsetCommand();
-            setProfileXDirectionXOffset.Profile = channelNumber;
-            setProfileXDirectionXOffset.Direction = direction;
+            var getChannelXDirectionXOffsetCommand = new GetChannelXDirectionXOffsetCommand();
+            getChannelXDirectionXOffsetCommand.Profile = channelNumber;
+            getChannelXDirectionXOffsetCommand.Direction = direction;
             object offSetValue = 0;
-            var result = ExecuteCommand(deviceHandle, setProfileXDirectionXOffset, out offSetValue);
+            var result = ExecuteCommand(deviceHandle, getChannelXDirectionXOffsetCommand, out offSetValue);
             offset = ConvertReturnValue<uint>(offSetValue);
             return result;
         }
