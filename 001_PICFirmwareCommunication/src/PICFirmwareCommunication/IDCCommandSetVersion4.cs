@@ -537,11 +537,11 @@ namespace PICFirmwareCommunication
         /// </summary>
         public StatusCode GetChannelXSensorSerialNumber(IntPtr deviceHandle, byte channelNumber, out int serialNumber)
         {
-            var getSnsrser = new GetChannelXSensorSerialNumberCommand();
-            getSnsrser.Profile = channelNumber;
-            object snsrserValue = string.Empty;
-            var result = ExecuteCommand(deviceHandle, getSnsrser, out snsrserValue);
-            serialNumber = ConvertReturnValue<int>(snsrserValue);
+            var getSensorSerialNumberCommand = new GetChannelXSensorSerialNumberCommand();
+            getSensorSerialNumberCommand.Profile = channelNumber;
+            object sensorSerialNumberValue = string.Empty;
+            var result = ExecuteCommand(deviceHandle, getSensorSerialNumberCommand, out sensorSerialNumberValue);
+            serialNumber = ConvertReturnValue<int>(sensorSerialNumberValue);
             return result;
         }
 
