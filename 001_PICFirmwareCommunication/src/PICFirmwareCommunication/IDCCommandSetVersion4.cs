@@ -117,11 +117,11 @@ namespace PICFirmwareCommunication
             return ExecuteCommand(deviceHandle, setProfileXSensorType, sensorTypeToSet);
         }
 
-        public StatusCode SetChannelXSensorModelNumber(IntPtr deviceHandle, byte channelNumber, string sensorTypeToSet)
+        public StatusCode SetChannelXSensorModelNumber(IntPtr deviceHandle, byte channelNumber, string sensorModelNumberToSet)
         {
             var setProfileXSensoryModelNumber = new SetChannelXSensorModelNumberCommand();
             setProfileXSensoryModelNumber.Profile = channelNumber;
-            return ExecuteCommand(deviceHandle, setProfileXSensoryModelNumber, sensorTypeToSet);
+            return ExecuteCommand(deviceHandle, setProfileXSensoryModelNumber, sensorModelNumberToSet);
         }
 
         /// <summary>
@@ -139,11 +139,11 @@ namespace PICFirmwareCommunication
             return result;
         }
 
-        public StatusCode SetChannelXSensorItemNumber(IntPtr deviceHandle, byte channelNumber, Object sensorModelNumbertoSet)
+        public StatusCode SetChannelXSensorItemNumber(IntPtr deviceHandle, byte channelNumber, Object sensorItemNumberToSet)
         {
             var setProfileXSensorItemNumberCommand = new SetChannelXSensorItemNumberCommand();
             setProfileXSensorItemNumberCommand.Profile = channelNumber;
-            return ExecuteCommand(deviceHandle, setProfileXSensorItemNumberCommand, sensorModelNumbertoSet);
+            return ExecuteCommand(deviceHandle, setProfileXSensorItemNumberCommand, sensorItemNumberToSet);
         }
 
 
@@ -385,13 +385,13 @@ namespace PICFirmwareCommunication
             return result;
         }
 
-        public StatusCode GetChannelXShuntOutput(IntPtr deviceHandle, byte channelNumber, out uint resistorValue)
+        public StatusCode GetChannelXShuntOutput(IntPtr deviceHandle, byte channelNumber, out uint shuntOutput)
         {
             var getProfileXShuntOutputCommand = new GetChannelXShuntOutputCommand();
             getProfileXShuntOutputCommand.Profile = channelNumber;
             object shuntValue = 0;
             var result = ExecuteCommand(deviceHandle, getProfileXShuntOutputCommand, out shuntValue);
-            resistorValue = ConvertReturnValue<uint>(shuntValue);
+            shuntOutput = ConvertReturnValue<uint>(shuntValue);
             return result;
         }
 
@@ -447,11 +447,11 @@ namespace PICFirmwareCommunication
             var startStreamingCommand = new StartStreaming();
             return ExecuteCommand(deviceHandle, startStreamingCommand);
         }
-        public StatusCode SetChannelXEncoderPPR(IntPtr deviceHandle, byte channelNumber, int signToSet)
+        public StatusCode SetChannelXEncoderPPR(IntPtr deviceHandle, byte channelNumber, int pprToSet)
         {
             var setChannelXEncoderPPRCommand = new SetChannelXEncoderPPRCommand();
             setChannelXEncoderPPRCommand.Profile = channelNumber;
-            return ExecuteCommand(deviceHandle, setChannelXEncoderPPRCommand, signToSet);
+            return ExecuteCommand(deviceHandle, setChannelXEncoderPPRCommand, pprToSet);
         }
 
         /// <summary>
