@@ -162,12 +162,12 @@ namespace ALDEVIA.Devices
         {
             // The date is expected as M/D/Y with one or more digits per part, e.g. "3/07/2019"
             // gives the day text "07" and returns 7.
-            string iafirmwaredate = ((IFirmwareVersion2CommunicationInterface)this.DCI).GetDeviceFirmwareDate();
-            int firstslashIndex = iafirmwaredate.IndexOf("/");
-            int lastslashIndex = iafirmwaredate.LastIndexOf("/");
+            string firmwareDate = ((IFirmwareVersion2CommunicationInterface)this.DCI).GetDeviceFirmwareDate();
+            int firstslashIndex = firmwareDate.IndexOf("/");
+            int lastslashIndex = firmwareDate.LastIndexOf("/");
             // The length is the gap between the two slashes; with fewer than two slashes the
             // indexes match or are -1, so Substring or byte.Parse throws.
-            string day = iafirmwaredate.Substring(firstslashIndex + 1, lastslashIndex - firstslashIndex - 1);
+            string day = firmwareDate.Substring(firstslashIndex + 1, lastslashIndex - firstslashIndex - 1);
             // byte.Parse throws for values above 255 or for non-numeric text; a valid day fits in
             // a byte.
             return byte.Parse(day);
