@@ -411,17 +411,17 @@ namespace ALDEVIA.Devices
             ((IFirmwareVersion2CommunicationInterface)DCI).RunPreStreamingOperations();
             // Streaming always uses profile 0's calibration model, whatever channel the caller has
             // in mind.
-            var channel1RangeFaultFaultModelT = ((ISupportDigitalProfileCalibrationModel)GetProfileCalibrationModel<ProfileCalibrationModel>(0));
+            var profileModel = ((ISupportDigitalProfileCalibrationModel)GetProfileCalibrationModel<ProfileCalibrationModel>(0));
             // The last entry of the sampling-rate table counts as the maximum rate. Only that
             // exact string selects the max-rate converter; every other rate uses the single-ADC
             // converter.
-            if (channel1RangeFaultFaultModelT.SamplingRate == GetChannelXSamplingRatePossibleValues(0).Last())
+            if (profileModel.SamplingRate == GetChannelXSamplingRatePossibleValues(0).Last())
             {
-                streamDataConverter = new USB225MaxSPSStreamDataConverter(channel1RangeFaultFaultModelT.ADCConversionService, 3, true);
+                streamDataConverter = new USB225MaxSPSStreamDataConverter(profileModel.ADCConversionService, 3, true);
             }
             else
             {
-                streamDataConverter = new SingleADCStreamDataConverter(channel1RangeFaultFaultModelT.ADCConversionService, 4, true);
+                streamDataConverter = new SingleADCStreamDataConverter(profileModel.ADCConversionService, 4, true);
             }
         }
 
@@ -431,14 +431,14 @@ namespace ALDEVIA.Devices
         /// </summary>
         public async Task PreStreamingOperationsAsync(object[] args = null)
         {
-            var channel1RangeFaultFaultModelT = ((ISupportDigitalProfileCalibrationModel)GetProfileCalibrationModel<ProfileCalibrationModel>(0));
-            if (channel1RangeFaultFaultModelT.SamplingRate == GetChannelXSamplingRatePossibleValues(0).Last())
+            var profileModel = ((ISupportDigitalProfileCalibrationModel)GetProfileCalibrationModel<ProfileCalibrationModel>(0));
+            if (profileModel.SamplingRate == GetChannelXSamplingRatePossibleValues(0).Last())
             {
-                streamDataConverter = new USB225MaxSPSStreamDataConverter(channel1RangeFaultFaultModelT.ADCConversionService, 3, true);
+                streamDataConverter = new USB225MaxSPSStreamDataConverter(profileModel.ADCConversionService, 3, true);
             }
             else
             {
-                streamDataConverter = new SingleADCStreamDataConverter(channel1RangeFaultFaultModelT.ADCConversionService, 4, true);
+                streamDataConverter = new SingleADCStreamDataConverter(profileModel.ADCConversionService, 4, true);
             }
             await ((IFirmwareVersion2CommunicationInterface)DCI).RunPreStreamingOperationsAsync();
         }
