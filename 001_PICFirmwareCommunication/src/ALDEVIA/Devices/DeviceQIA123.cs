@@ -109,8 +109,8 @@ namespace ALDEVIA.Devices
             var firmwareVersion = this.GetFirmwareVersion();
             var dotIndex = firmwareVersion.IndexOf(".");
             var subStringAfterDot = firmwareVersion.Substring(dotIndex + 1);
-            var indexOfLedder = subStringAfterDot.IndexOf("-");
-            var minorLength = indexOfLedder >= 0 ? indexOfLedder : subStringAfterDot.Length;
+            var dashIndex = subStringAfterDot.IndexOf("-");
+            var minorLength = dashIndex >= 0 ? dashIndex : subStringAfterDot.Length;
             return int.Parse(subStringAfterDot.Substring(0, minorLength));
         }
 
