@@ -77,8 +77,8 @@ namespace ALDEVIA.Devices
                 byte encChan1Checksum = adjustedPacketArray[i + 11];
                 var Chan2ChecsVal = ConvertBytesCheckSumWithoutPlus1(encChan1High, encChan1Middle, encChan1Low);
 
-                var passLegitimate = ConvertBytesCheckSumWithoutPlus1(high, middle, low);
-                if (passLegitimate == adcChecksum && Chan1ChecsVal == adcChan1Checksum
+                var computedChecksum = ConvertBytesCheckSumWithoutPlus1(high, middle, low);
+                if (computedChecksum == adcChecksum && Chan1ChecsVal == adcChan1Checksum
                     && Chan2ChecsVal == encChan1Checksum)
                 {
                     foundIndex = true;
@@ -497,17 +497,17 @@ namespace ALDEVIA.Devices
                 byte low = adjustedPacketArray[i + 2];
                 byte checksum = adjustedPacketArray[i + 3];
 
-                int passLegitimate;
+                int computedChecksum;
                 // Must match the choice in CalculateADC, or aligned packets would fail decoding.
                 if (IncrementChecksum)
                 {
-                    passLegitimate = ConvertBytesCheckSumWithPlus1(high, middle, low);
+                    computedChecksum = ConvertBytesCheckSumWithPlus1(high, middle, low);
                 }
                 else
                 {
-                    passLegitimate = ConvertBytesCheckSumWithoutPlus1(high, middle, low);
+                    computedChecksum = ConvertBytesCheckSumWithoutPlus1(high, middle, low);
                 }
-                if (passLegitimate == checksum)
+                if (computedChecksum == checksum)
                 {
                     foundIndex = true;
                     adcIndex = 1;
@@ -595,8 +595,8 @@ namespace ALDEVIA.Devices
                 byte high = adjustedPacketArray[i];
                 byte middle = adjustedPacketArray[i + 1];
                 byte checksum = adjustedPacketArray[i + 2];
-                var passLegitimate = ConvertBytesCheckSumWithoutPlus1(high, middle);
-                if (passLegitimate == checksum)
+                var computedChecksum = ConvertBytesCheckSumWithoutPlus1(high, middle);
+                if (computedChecksum == checksum)
                 {
                     foundIndex = true;
                     adcIndex = 1;
