@@ -100,11 +100,11 @@ namespace ALDEVIA.DeviceCommunication
 
         public override Device CreateDeviceType()
         {
-            string stringType = GetBoardType();
+            string boardType = GetBoardType();
 
             // No serial number is passed on this path; the device is built from the board type
             // alone.
-            return DetermineDevice(stringType, string.Empty);
+            return DetermineDevice(boardType, string.Empty);
         }
 
         /// <summary>
