@@ -1222,9 +1222,9 @@ namespace ALDEVIA.DeviceCommunication
 
             // Only bit 0x10 counts. Example: a reply of 18 gives 16 / 16 = 1, so two directions. A
             // reply that does not parse leaves 0 and gives one direction.
-            int boolCheck = (valueInt & 0x10) / 16;
+            int bidirectionalBit = (valueInt & 0x10) / 16;
 
-            if (boolCheck == 0)
+            if (bidirectionalBit == 0)
             {
                 valueInt = 1;
             }
