@@ -1175,11 +1175,11 @@ namespace ALDEVIA.DeviceCommunication
         {
             // Same packing as SetProfileXSamplingRate: gain 3 with a stored rate of 4 sends 52.
             // The current rate is read back so it is kept.
-            int bitSettingsMinus2 = value << 4;
+            int shiftedGain = value << 4;
 
             int previousSamplingRate = GetProfileXSamplingRate(profile);
 
-            int valueToSend = bitSettingsMinus2 + previousSamplingRate;
+            int valueToSend = shiftedGain + previousSamplingRate;
 
             dll.Set_ADC_Configuration2(_deviceHandle, valueToSend, (byte)(profile));
         }
