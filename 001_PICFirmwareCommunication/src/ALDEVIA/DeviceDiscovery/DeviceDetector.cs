@@ -118,9 +118,9 @@ namespace ALDEVIA.DeviceDiscovery
             uint numberOfDevices = 0;
 
             this.latestStatus = myFtdiDevice.GetNumberOfDevices(ref numberOfDevices);
-            Dictionary<string, string> x1 = new Dictionary<string, string>();
+            Dictionary<string, string> serialMap = new Dictionary<string, string>();
             // Zero devices gives an empty map without calling GetDeviceList.
-            if (numberOfDevices == 0) return x1;
+            if (numberOfDevices == 0) return serialMap;
             FTDI.FT_DEVICE_INFO_NODE[] ftdiDeviceList = new FTDI.FT_DEVICE_INFO_NODE[numberOfDevices];
             this.latestStatus = myFtdiDevice.GetDeviceList(ftdiDeviceList);
             // When the last sync scan found fewer entries than FTDI reports, each slot gets a
@@ -129,9 +129,9 @@ namespace ALDEVIA.DeviceDiscovery
             {
                 for (int i = 0; i < numberOfDevices; i++)
                 {
-                    x1["oldModel" + i] = "oldModel" + i;
+                    serialMap["oldModel" + i] = "oldModel" + i;
                 }
-                return x1;
+                return serialMap;
             }
             // Pairs FTDI slot i with latestDevices[i] by position, so the result only lines up
             // when the scan stored entries in FTDI index order.
@@ -140,9 +140,9 @@ namespace ALDEVIA.DeviceDiscovery
                 var serialFromFTDI = ftdiDeviceList[i].SerialNumber;
                 var serialFromDeviceEntry = this.latestDevices[i].serialNumber;
                 // Keyed by FTDI serial; a repeated FTDI serial keeps only the last pairing.
-                x1[serialFromFTDI] = serialFromDeviceEntry;
+                serialMap[serialFromFTDI] = serialFromDeviceEntry;
             }
-            return x1;
+            return serialMap;
         }
 
         /// <summary>
