@@ -1,5 +1,5 @@
 // Part of the stand-in for FTDI's D2XX driver (see FTDI.cs): a simulated instrument that speaks
-// the firmware command set ("protocol = qia"), not a real one. It answers the frames that 001's
+// the firmware command set ("protocol = qia"), not a real one. It answers the frames that the library's
 // CommandBase builds, [00, size, hi, lo, arguments…, payload…, checksum], where the checksum is
 // the low byte of the sum of every byte times its position (from 1). A reply is framed the same
 // way and is built when it is read, as long as the read asks for (one opcode can have decoders of
