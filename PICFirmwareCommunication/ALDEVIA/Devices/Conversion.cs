@@ -39,8 +39,7 @@ namespace ALDEVIA.Devices
                 this.LoadingPointValuesDirection2 = (double[])copyThis.LoadingPointValuesDirection2?.Clone();
                 this.LoadOfLoadingPointsDirection1 = (float[])copyThis.LoadOfLoadingPointsDirection1?.Clone();
                 this.LoadOfLoadingPointsDirection2 = (float[])copyThis.LoadOfLoadingPointsDirection2?.Clone();
-                // Writes only into the existing first element of the loading point array, so it
-                // has no effect until LoadingPointValuesDirection1 has been assigned.
+                // Writes only into the first element of the loading point array copied above.
                 this.OffsetValueDirection1 = copyThis.OffsetValueDirection1;
                 this.OffsetValueDirection2 = copyThis.OffsetValueDirection2;
                 this.FullScaleValueDirection1 = copyThis.FullScaleValueDirection1;
