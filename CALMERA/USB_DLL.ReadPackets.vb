@@ -101,6 +101,8 @@ Partial Public Class USB_DLL
             'Check that all the expected data was captured within the TimeOut period
         Loop Until _FT_RxQ_Bytes >= PacketSizeReceived
 
+        If Not ReadLastByteOfPrefixedReply(TimeOut) Then Exit Sub
+
         'If FT_In_Buffer(0) is 255 then extract the AdditionalPacketInfo
         If _FT_In_Buffer(0) = &HFF Then
             ' An &HFF first byte marks a reply with one extra leading byte, which shifts every
@@ -375,6 +377,8 @@ Partial Public Class USB_DLL
             'Check that all the expected data was captured within the TimeOut period
         Loop Until _FT_RxQ_Bytes >= PacketSizeReceived
 
+        If Not ReadLastByteOfPrefixedReply(TimeOut) Then Exit Sub
+
         'If FT_In_Buffer(0) is 255 then extract the AdditionalPacketInfo
         If _FT_In_Buffer(0) = &HFF Then
             If _FT_In_Buffer(1) <> PacketNumberReceived Then
@@ -519,6 +523,39 @@ Partial Public Class USB_DLL
         ReadStatus = "Finished"
 
     End Sub
+
+
+    ''' <summary>
+    ''' A reply with the &amp;HFF leading byte is one byte longer than PacketSizeReceived. When only
+    ''' PacketSizeReceived bytes were read, this waits until TimeOut for the last byte and places
+    ''' it at index PacketSizeReceived. It returns False, with _ErrorDescription set, on a timeout
+    ''' or a driver error.
+    ''' </summary>
+    Private Function ReadLastByteOfPrefixedReply(ByVal TimeOut As Integer) As Boolean
+        If _FT_In_Buffer(0) <> &HFF Or _FT_RxQ_Bytes <> PacketSizeReceived Then Return True
+        Do
+            If System.Environment.TickCount - LastTickCount > TimeOut Then
+                FTD2XX.FTPurge()
+                _ErrorDescription = "Timeout Error"
+                Return False
+            End If
+            FTD2XX.FTGetStatus()
+            If _FT_Status <> 0 Then
+                _DeviceStatus = _FT_Status
+                _ErrorDescription = GetErrorDescription(_DeviceStatus)
+                Return False
+            End If
+        Loop Until _FT_RxQ_Bytes >= 1
+        FTD2XX.FTRead(1)
+        If _FT_Status <> 0 Then
+            _DeviceStatus = _FT_Status
+            _ErrorDescription = GetErrorDescription(_DeviceStatus)
+            Return False
+        End If
+        _FT_In_Buffer(PacketSizeReceived) = _FT_In_Buffer(0)
+        _FT_In_Buffer(0) = &HFF
+        Return True
+    End Function
 
 
     ''' <summary>
