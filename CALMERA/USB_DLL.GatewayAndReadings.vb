@@ -46,6 +46,10 @@ Partial Public Class USB_DLL
                     HighByte = Address2
                     LowByte = Address1
                     Write_EEPROM_Register(DeviceHandle, Convert.ToByte("92", 16), HighByte, LowByte)
+                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then
+                        Set_Source_IP_Address = "Error"
+                        Exit Function
+                    End If
 
                     HighByte = Address4
                     LowByte = Address3
@@ -167,7 +171,15 @@ Partial Public Class USB_DLL
         End If
 
         Write_Memory_Register(DeviceHandle, MemoryLocation1, 0)
+        If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then
+            Reset_Angle = "Error"
+            Exit Function
+        End If
         Write_Memory_Register(DeviceHandle, MemoryLocation2, 0)
+        If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then
+            Reset_Angle = "Error"
+            Exit Function
+        End If
         Write_Memory_Register(DeviceHandle, MemoryLocation3, 0)
 
         If WriteStatus <> "Finished" Then
