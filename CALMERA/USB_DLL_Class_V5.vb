@@ -470,6 +470,7 @@ Partial Public Class USB_DLL
         If _FT_Status <> 0 Then 'Return  An ErrorCode From The Sub
             _DeviceHandle = 0
             _DeviceStatus = _FT_Status
+            FTClose()
             _ErrorDescription = GetErrorDescription(_DeviceStatus)
             Exit Sub
         End If
@@ -479,6 +480,7 @@ Partial Public Class USB_DLL
         If _FT_Status <> 0 Then 'Return  An ErrorCode From The Sub
             _DeviceHandle = 0
             _DeviceStatus = _FT_Status
+            FTClose()
             _ErrorDescription = GetErrorDescription(_DeviceStatus)
             Exit Sub
         End If
@@ -489,6 +491,7 @@ Partial Public Class USB_DLL
         If _FT_Status <> 0 Then 'Return  An ErrorCode From The Sub
             _DeviceHandle = 0
             _DeviceStatus = _FT_Status
+            FTClose()
             _ErrorDescription = GetErrorDescription(_DeviceStatus)
             Exit Sub
         End If
@@ -498,6 +501,7 @@ Partial Public Class USB_DLL
         If _FT_Status <> 0 Then 'Return  An ErrorCode From The Sub
             _DeviceHandle = 0
             _DeviceStatus = _FT_Status
+            FTClose()
             _ErrorDescription = GetErrorDescription(_DeviceStatus)
             Exit Sub
         End If
@@ -509,6 +513,7 @@ Partial Public Class USB_DLL
         If _FT_Status <> 0 Then
             _DeviceHandle = 0
             _DeviceStatus = _FT_Status
+            FTClose()
             _ErrorDescription = GetErrorDescription(_DeviceStatus)
             Exit Sub
         End If
