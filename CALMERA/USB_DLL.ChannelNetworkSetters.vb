@@ -555,9 +555,11 @@ Partial Public Class USB_DLL
                     HighByte = Address2
                     LowByte = Address1
                     Call Write_EEPROM_Register(DeviceHandle, &H80, HighByte, LowByte)
+                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                     HighByte = Address4
                     LowByte = Address3
                     Call Write_EEPROM_Register(DeviceHandle, &H82, HighByte, LowByte)
+                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                     HighByte = Address6
                     LowByte = Address5
                     Call Write_EEPROM_Register(DeviceHandle, &H84, HighByte, LowByte)
@@ -603,6 +605,7 @@ Partial Public Class USB_DLL
                     HighByte = Address2
                     LowByte = Address1
                     Call Write_EEPROM_Register(DeviceHandle, &H86, HighByte, LowByte)
+                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                     HighByte = Address4
                     LowByte = Address3
                     Call Write_EEPROM_Register(DeviceHandle, &H88, HighByte, LowByte)

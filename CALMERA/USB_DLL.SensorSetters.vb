@@ -416,11 +416,15 @@ Partial Public Class USB_DLL
                     ' pair goes to the address plus one, the second to the address itself. The
                     ' shunt value uses the same layout at 110 and 111.
                     Call Write_Channel_Register(DeviceHandle, ChannelNumber, MemoryLocation1 + 1, SignByte)
+                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                     Call Write_Channel_Register(DeviceHandle, ChannelNumber, MemoryLocation1, HighByte)
+                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                     Call Write_Channel_Register(DeviceHandle, ChannelNumber, MemoryLocation2 + 1, MiddleByte)
+                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                     Call Write_Channel_Register(DeviceHandle, ChannelNumber, MemoryLocation2, LowByte)
                 Case Else
                     Call Write_EEPROM_Register(DeviceHandle, MemoryLocation1, SignByte, HighByte)
+                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                     Call Write_EEPROM_Register(DeviceHandle, MemoryLocation2, MiddleByte, LowByte)
             End Select
 
@@ -477,10 +481,13 @@ Partial Public Class USB_DLL
                         Exit Function
                     Case 1, 2, 3, 4, 6, 7, 8, 11, 12, 13, 14, 16, 17, 19
                         Call Write_EEPROM_Register(DeviceHandle, 112, 255, HighByte)
+                        If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                         Call Write_EEPROM_Register(DeviceHandle, 110, MiddleByte, LowByte)
                     Case 9, 18
                         Call Write_Channel_Register(DeviceHandle, ChannelNumber, 112, HighByte)
+                        If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                         Call Write_Channel_Register(DeviceHandle, ChannelNumber, 111, MiddleByte)
+                        If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
                         Call Write_Channel_Register(DeviceHandle, ChannelNumber, 110, LowByte)
                     Case Else
                         _ErrorDescription = "Invalid Type of Board"
