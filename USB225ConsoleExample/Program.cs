@@ -37,7 +37,7 @@ namespace USB225ConsoleExample
             Console.WriteLine("Sampling rate set to original configuration of :" + currentSamplingRate);
 
             // Read blocks until input arrives, which keeps the console window open.
-            int x = Console.Read();
+            Console.Read();
         }
     }
 }

@@ -31,7 +31,7 @@ namespace USB225StreamingExample
                     var streamingDataPoints = dev.GetStreamingDataConverted();
                     foreach (var streamingDataPoint in streamingDataPoints)
                     {
-                        Console.WriteLine(streamingDataPoint.ConvertedValue.ToString());
+                        Console.WriteLine(streamingDataPoint.ConvertedValue);
                     }
                 }
             } while (Console.ReadKey(true).Key != ConsoleKey.Q);

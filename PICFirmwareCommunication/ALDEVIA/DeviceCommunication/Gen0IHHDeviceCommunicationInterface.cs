@@ -702,7 +702,7 @@ namespace ALDEVIA.DeviceCommunication
         /// </summary>
         public object GetStreamingDataForProfileX(int profile)
         {
-            return dll.Fast_Data_Request(_deviceHandle, (byte)0, (byte)0, CachedBoardType, SamplingRateForStream, FirmwareVersionForStream, (byte)profile);
+            return dll.Fast_Data_Request(_deviceHandle, 0, 0, CachedBoardType, SamplingRateForStream, FirmwareVersionForStream, (byte)profile);
         }
     }
 }

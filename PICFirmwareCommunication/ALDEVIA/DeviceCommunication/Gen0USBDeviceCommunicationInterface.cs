@@ -1151,7 +1151,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             // Sampling rate and firmware version are read once here, so they must be fetched
             // before streaming starts and the streaming calls stay short.
-            SamplingRateForStream = GetProfileXSamplingRate(profile).ToString().ToString();
+            SamplingRateForStream = GetProfileXSamplingRate(profile).ToString();
 
             FirmwareVersionForTest = GetFirmwareVersion();
         }
@@ -1160,7 +1160,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             // CachedBoardType is set only by GetBoardType, so that method must have run on this
             // object before streaming.
-            return dll.Fast_Data_Request(_deviceHandle, (byte)0, (byte)0, CachedBoardType, SamplingRateForStream, FirmwareVersionForTest, (byte)profile);
+            return dll.Fast_Data_Request(_deviceHandle, 0, 0, CachedBoardType, SamplingRateForStream, FirmwareVersionForTest, (byte)profile);
         }
 
         #endregion Retrievals

@@ -572,7 +572,7 @@ namespace ALDEVIA.DeviceCommunication
         /// </summary>
         public void UpdateDigitalCalibrationLoadValue(int pointIndex, float loadValue, bool isClockwise, int numberOfLoadingPoints, int profile)
         {
-            var pointToChange = activeCalibrationProfiles[profile].DigitalCalibrationPoints.Where(x => x.PointIndex == pointIndex && x.Direction == (CalibrationDirections)(isClockwise == true ? 0 : 1)).First();
+            var pointToChange = activeCalibrationProfiles[profile].DigitalCalibrationPoints.Where(x => x.PointIndex == pointIndex && x.Direction == (isClockwise ? CalibrationDirections.Positive : CalibrationDirections.Negative)).First();
             pointToChange.Load = loadValue;
         }
 
@@ -583,7 +583,7 @@ namespace ALDEVIA.DeviceCommunication
         /// </summary>
         public void UpdateDigitalCalibrationPointADCValue(int pointIndex, uint ADCValue, bool isClockwise, int numberOfLoadingPoints, int profile)
         {
-            var loadedPoint = activeCalibrationProfiles[profile].DigitalCalibrationPoints.FirstOrDefault(x => x.PointIndex == pointIndex && x.Direction == (CalibrationDirections)(isClockwise == true ? 0 : 1));
+            var loadedPoint = activeCalibrationProfiles[profile].DigitalCalibrationPoints.FirstOrDefault(x => x.PointIndex == pointIndex && x.Direction == (isClockwise ? CalibrationDirections.Positive : CalibrationDirections.Negative));
             if (loadedPoint != null)
             {
                 activeCalibrationProfiles[profile].DigitalCalibrationPoints.Remove(loadedPoint);
@@ -596,7 +596,7 @@ namespace ALDEVIA.DeviceCommunication
                 {
                     PointIndex = pointIndex,
                     ADCValue = ADCValue,
-                    Direction = (CalibrationDirections)(isClockwise == true ? 0 : 1)
+                    Direction = isClockwise ? CalibrationDirections.Positive : CalibrationDirections.Negative
                 };
 
                 activeCalibrationProfiles[profile].DigitalCalibrationPoints.Add(newLoad);

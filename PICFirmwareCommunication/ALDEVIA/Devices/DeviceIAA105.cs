@@ -283,10 +283,9 @@ namespace ALDEVIA.Devices
         public void SetSystemControlDevice(string source)
         {
             var lut = new IAA105SystemControlDeviceLUT();
-            // The display name is mapped back to its key, and that key must parse as an integer
-            // for Convert.ToInt32.
+            // The display name is mapped back to its key.
             var key = lut.DetermineKeyFromValue(source);
-            (DCI as IFirmwareVersion2CommunicationInterface).SetSystemControlDevice(Convert.ToInt32(key));
+            (DCI as IFirmwareVersion2CommunicationInterface).SetSystemControlDevice(key);
         }
 
         public void SetShuntValue(string shuntValue)

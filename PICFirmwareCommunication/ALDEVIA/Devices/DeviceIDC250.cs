@@ -285,9 +285,8 @@ namespace ALDEVIA.Devices
         public string GetChannelXCurrentInput(int channel)
         {
             int profileNumber = GetProfileNumberForChannel(channel);
-            // The firmware returns a numeric key, which is cast to int and mapped to its display
-            // string.
-            return currentInputLUT.DetermineValueFromKey((int)((DCI as IFirmwareVersion2CommunicationInterface).GetProfileXCurrentInput(profileNumber)));
+            // The firmware returns a numeric key, which is mapped to its display string.
+            return currentInputLUT.DetermineValueFromKey((DCI as IFirmwareVersion2CommunicationInterface).GetProfileXCurrentInput(profileNumber));
         }
 
         public void SetChannelXCurrentInput(int channel, string currentInput)
@@ -522,9 +521,7 @@ namespace ALDEVIA.Devices
                 as ISupportDigitalProfileCalibrationModel;
             uint result = (DCI as IFirmwareVersion2CommunicationInterface).GetProfileXAlarmXThreshold(profileNumber, alarmNumber, thresholdNumber);
             // The raw threshold is converted with the channel's ADC model, as live readings are.
-            double toConvert = profileModel.ADCConversionService.ConvertADC(result);
-
-            return toConvert;
+            return profileModel.ADCConversionService.ConvertADC(result);
         }
 
         public void SetChannelXAlarmXThresholdXValue(int channelNumber, int alarmNumber, int thresholdNumber, double value)

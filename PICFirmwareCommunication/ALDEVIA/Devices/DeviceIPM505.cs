@@ -498,9 +498,7 @@ namespace ALDEVIA.Devices
 
             int alarmLimitValue = ((IFirmwareVersion2CommunicationInterface)DCI).GetProfileXAlarmXLimit(translatedChannelNumber, alarmNumber);
             // Any nonzero value from the device reads as "High"; only 0 reads as "Low".
-            string alarmLimit = (alarmLimitValue != 0) ? "High" : "Low";
-
-            return alarmLimit;
+            return (alarmLimitValue != 0) ? "High" : "Low";
         }
 
         public void SetChannelXAlarmXLimit(int channelNumber, int alarmNumber, string limit)

@@ -81,12 +81,11 @@ namespace ALDEVIA.Devices
         /// </summary>
         internal override Dictionary<string, string> DeviceProperties()
         {
-            var dicionary = new Dictionary<string, string>
+            return new Dictionary<string, string>
             {
-                { "DeviceSerialNumber", this.GetInstrumentSerialNumber().ToString() },
-                { "SamplingRate", this.GetProfileXSamplingRate(0).ToString() },
+                { "DeviceSerialNumber", this.GetInstrumentSerialNumber() },
+                { "SamplingRate", this.GetProfileXSamplingRate(0) },
             };
-            return dicionary;
         }
 
         /// <summary>

@@ -299,8 +299,7 @@ namespace ALDEVIA.Devices
         /// </summary>
         public void SetChannelXDirectionXOffset(int channelNumber, CalibrationDirections direction, uint offset)
         {
-            double offsetDouble = Convert.ToDouble(offset);
-            (ProfileCalibrationModels[channelNumber] as ISupportDigitalProfileCalibrationModel).ADCConversionService.Offset = offsetDouble;
+            (ProfileCalibrationModels[channelNumber] as ISupportDigitalProfileCalibrationModel).ADCConversionService.Offset = offset;
         }
     }
 }

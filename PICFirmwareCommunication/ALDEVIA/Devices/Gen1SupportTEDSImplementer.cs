@@ -42,9 +42,7 @@ namespace ALDEVIA.Devices
 
          int lowAddressAsHex = lowAddress * 32;
 
-         byte[] result = TEDSData.Skip(lowAddressAsHex).Take(32).ToArray();
-
-         return result;
+         return TEDSData.Skip(lowAddressAsHex).Take(32).ToArray();
       }
 
       public uint GetTEDSEngineeringUnit()

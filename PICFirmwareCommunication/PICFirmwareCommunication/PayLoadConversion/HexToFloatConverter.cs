@@ -20,8 +20,7 @@ namespace PICFirmwareCommunication.PayLoadConversion
             int counter = 0;
             for (int dataIndex = commBufferSize - payloadSize - 1; dataIndex < commBufferSize - 1; dataIndex++)
             {
-                var hexValue = Convert.ToByte(responseData[dataIndex]);
-                floatBytes[counter] = hexValue;
+                floatBytes[counter] = responseData[dataIndex];
 
                 counter++;
             }
@@ -38,8 +37,7 @@ namespace PICFirmwareCommunication.PayLoadConversion
             int counter = 0;
             for (int dataIndex = 0; dataIndex < commBufferSize; dataIndex++)
             {
-                var hexValue = Convert.ToByte(responseData[dataIndex]);
-                floatBytes[counter] = hexValue;
+                floatBytes[counter] = responseData[dataIndex];
 
                 counter++;
             }

@@ -206,8 +206,7 @@ namespace PICFirmwareCommunication.SerialCommunicationMedium
 
             ReadCommand(deviceHandle, command, out commandResponse, out receiveSize);
 
-            var slicedResponse = commandResponse.Take((int)receiveSize).ToArray();
-            commandResponse = slicedResponse;
+            commandResponse = commandResponse.Take((int)receiveSize).ToArray();
 
             return statusCode;
         }
@@ -364,9 +363,7 @@ namespace PICFirmwareCommunication.SerialCommunicationMedium
         {
             if (FTDIDevice.IsOpen)
             {
-                FTD2XX_NET.FTDI.FT_STATUS retsult = FTDIDevice.Close();
-
-                ProcessReturnCode(retsult);
+                ProcessReturnCode(FTDIDevice.Close());
 
                 _portIsOpen = false;
             }

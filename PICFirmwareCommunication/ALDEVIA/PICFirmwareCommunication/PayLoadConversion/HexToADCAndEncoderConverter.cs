@@ -17,11 +17,11 @@ namespace ALDEVIA.PICFirmwareCommunication.PayLoadConversion {
             var secondStart = firstStop;
             var secondStop = len - 1;
             for (var i = firstIndex; i < firstStop; i++) {
-                actualADCHex[i - firstStop + 4] = Convert.ToByte(responseData[i]);
+                actualADCHex[i - firstStop + 4] = responseData[i];
             }
 
             for (var j = secondStart; j < secondStop; j++) {
-                actualEncoderHex[j - secondStart] = Convert.ToByte(responseData[j]);
+                actualEncoderHex[j - secondStart] = responseData[j];
             }
             // The bytes are reversed so that BitConverter, on a little-endian machine, reads them
             // as big-endian. An ADC half shorter than 4 bytes is placed at the end, so the leading
@@ -40,11 +40,11 @@ namespace ALDEVIA.PICFirmwareCommunication.PayLoadConversion {
             var actualADCHex = new byte[4];
             var actualEncoderHex = new byte[4];
             for (var i = 0; i < len / 2; i++) {
-                actualADCHex[i] = Convert.ToByte(responseData[i]);
+                actualADCHex[i] = responseData[i];
             }
 
             for (var j = len / 2; j < len; j++) {
-                actualEncoderHex[j - len / 2] = Convert.ToByte(responseData[j]);
+                actualEncoderHex[j - len / 2] = responseData[j];
             }
             var actualADCHexString = BitConverter.ToUInt32(actualADCHex, 0);
             return Tuple.Create(actualADCHexString, actualEncoderHex);
