@@ -119,9 +119,9 @@ namespace PICFirmwareCommunication
 
         public StatusCode SetChannelXSensorModelNumber(IntPtr deviceHandle, byte channelNumber, string sensorModelNumberToSet)
         {
-            var setProfileXSensoryModelNumber = new SetChannelXSensorModelNumberCommand();
-            setProfileXSensoryModelNumber.Profile = channelNumber;
-            return ExecuteCommand(deviceHandle, setProfileXSensoryModelNumber, sensorModelNumberToSet);
+            var setProfileXSensorModelNumber = new SetChannelXSensorModelNumberCommand();
+            setProfileXSensorModelNumber.Profile = channelNumber;
+            return ExecuteCommand(deviceHandle, setProfileXSensorModelNumber, sensorModelNumberToSet);
         }
 
         /// <summary>
@@ -485,7 +485,7 @@ namespace PICFirmwareCommunication
         /// Stops the device stream and hands back whatever data is still queued together with the
         /// stop reply.
         /// </summary>
-        public StatusCode StopStreaming(IntPtr deviceHandle, out object remaingData)
+        public StatusCode StopStreaming(IntPtr deviceHandle, out object remainingData)
         {
             var stopStreamingCommand = new StopStreaming();
             int bytesAvailable = 0;
@@ -500,7 +500,7 @@ namespace PICFirmwareCommunication
             WriteCommand(deviceHandle, stopStreamingCommand);
             var readResult = ReadCommand(deviceHandle, stopStreamingCommand, out byte[] readContents, out int bytesRead);
             var result = StatusCodeGenerator(readResult, EnsurePacketValidity(readContents), stopStreamingCommand, bytesRead);
-            remaingData = stopStreamingCommand.ConvertReturnValue(readContents);
+            remainingData = stopStreamingCommand.ConvertReturnValue(readContents);
             return result;
         }
 
@@ -513,9 +513,9 @@ namespace PICFirmwareCommunication
 
         public StatusCode GetNumberOfChannelsUsed(IntPtr deviceHandle, out int numberOfChannelsUsed)
         {
-            var getNumberOfChannelUsedCommad = new GetNumberOfChannelsUsedCommand();
+            var getNumberOfChannelsUsedCommand = new GetNumberOfChannelsUsedCommand();
             object numberOfChannelValue = 0;
-            var result = ExecuteCommand(deviceHandle, getNumberOfChannelUsedCommad, out numberOfChannelValue);
+            var result = ExecuteCommand(deviceHandle, getNumberOfChannelsUsedCommand, out numberOfChannelValue);
             numberOfChannelsUsed = ConvertReturnValue<int>(numberOfChannelValue);
             return result;
         }

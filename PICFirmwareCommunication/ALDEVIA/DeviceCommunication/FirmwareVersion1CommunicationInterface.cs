@@ -167,7 +167,7 @@ namespace ALDEVIA.DeviceCommunication
             throw new NotImplementedException();
         }
 
-        public Int32 SetChannelXSensorModelNumber(Int32 channeNumber, String modelNumber)
+        public Int32 SetChannelXSensorModelNumber(Int32 channelNumber, String modelNumber)
         {
             throw new NotImplementedException();
         }

@@ -481,9 +481,9 @@ namespace ALDEVIA.DeviceCommunication
         /// The point count also drives the slot mapping for the other direction, so changing it
         /// moves where those points are read and written.
         /// </summary>
-        public SetCommandResult SetNumberOfLoadingPoints(int sensorOutputNumnber, int numberOfLoadingPoints)
+        public SetCommandResult SetNumberOfLoadingPoints(int sensorOutputNumber, int numberOfLoadingPoints)
         {
-            SetProfileXNumberOfLoadingPoints command = new SetProfileXNumberOfLoadingPoints() { Profile = (byte)sensorOutputNumnber };
+            SetProfileXNumberOfLoadingPoints command = new SetProfileXNumberOfLoadingPoints() { Profile = (byte)sensorOutputNumber };
             LoggerDebug("SetNumberOfLoadingPoints", command);
             command.SetPayloadValue(numberOfLoadingPoints);
             commandExecutionService.OpenPort(_systemIndex);
@@ -898,21 +898,21 @@ namespace ALDEVIA.DeviceCommunication
         /// <summary>
         /// The IO number goes into custom argument slot 0 rather than the profile field.
         /// </summary>
-        public int GDDIF(int _currentIONumber)
+        public int GDDIF(int ioNumber)
         {
             GetDeviceDiscreteIOFunction command = new GetDeviceDiscreteIOFunction();
-            command.SetCustomArguementData(0, (byte)_currentIONumber);
+            command.SetCustomArguementData(0, (byte)ioNumber);
             object output = null;
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommand(command, out output);
             return ConversionUtility.SafeConvertLocalized<int>(output);
         }
 
-        public void SDDIF(int _currentIONumber, int keyToSet)
+        public void SDDIF(int ioNumber, int keyToSet)
         {
             SetDeviceDiscreteIOFunction command = new SetDeviceDiscreteIOFunction();
             LoggerDebug(" SetDeviceDiscreteIOFunction", command);
-            command.SetCustomArguementData(0, (byte)_currentIONumber);
+            command.SetCustomArguementData(0, (byte)ioNumber);
             command.SetPayloadValue(keyToSet);
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommandWithTimeout(command, timeout: 50);
@@ -1194,17 +1194,17 @@ namespace ALDEVIA.DeviceCommunication
         /// </summary>
         public void SetDigitalCalibrationPoint(LoadingPoint pointValues, int numberOfLoadingPoints, int profile)
         {
-            int trueLoadPointnumber = DetermineTrueLoadingPointNumber(pointValues.PointIndex, pointValues.Direction, numberOfLoadingPoints);
+            int trueLoadPointNumber = DetermineTrueLoadingPointNumber(pointValues.PointIndex, pointValues.Direction, numberOfLoadingPoints);
             SetProfileXPhysicallyAppliedLoadAtPointX setLoadCommand = new SetProfileXPhysicallyAppliedLoadAtPointX();
             LoggerDebug("SetProfileXPhysicallyAppliedLoadAtPointX ", setLoadCommand);
             setLoadCommand.Profile = (byte)profile;
-            setLoadCommand.Point = (byte)trueLoadPointnumber;
+            setLoadCommand.Point = (byte)trueLoadPointNumber;
             setLoadCommand.SetPayloadValue(pointValues.Load);
             commandExecutionService.OpenPort(_systemIndex);
             commandExecutionService.ExecuteCommandWithTimeout(setLoadCommand, timeout: 50);
             SetProfileXAnalogToDigitalCalibrationValueAtPointX setDigitalCalibrationPoint = new SetProfileXAnalogToDigitalCalibrationValueAtPointX();
             LoggerDebug(" SetProfileXAnalogToDigitalCalibrationValueAtPointX", setDigitalCalibrationPoint);
-            setDigitalCalibrationPoint.Point = (byte)trueLoadPointnumber;
+            setDigitalCalibrationPoint.Point = (byte)trueLoadPointNumber;
             setDigitalCalibrationPoint.Profile = (byte)profile;
             setDigitalCalibrationPoint.SetPayloadValue(pointValues.ADCValue);
             commandExecutionService.OpenPort(_systemIndex);
@@ -2132,17 +2132,17 @@ namespace ALDEVIA.DeviceCommunication
         }
 
         /// <summary>
-        /// With requireTImeout the preamble is first requested with an 8000 ms limit and then
+        /// With requireTimeout the preamble is first requested with an 8000 ms limit and then
         /// requested again with the default. The bytes returned are always those of the second
         /// exchange.
         /// </summary>
-        public byte[] GetDataLoggingPreamble(int logIndex, bool requireTImeout)
+        public byte[] GetDataLoggingPreamble(int logIndex, bool requireTimeout)
         {
             GetDataLoggingPreamble command = new GetDataLoggingPreamble();
             command.LogIndex = (byte)logIndex;
             object output = null;
             commandExecutionService.OpenPort(_systemIndex);
-            if (requireTImeout)
+            if (requireTimeout)
             {
                 commandExecutionService.ExecuteCommandWithTimeout(command, out output, 8000, canFail: true);
             }
@@ -2153,13 +2153,13 @@ namespace ALDEVIA.DeviceCommunication
         /// <summary>
         /// Same sequence as GetDataLoggingPreamble, using the SENSLOG Plus variant of the command.
         /// </summary>
-        public byte[] GetDataLoggingPreambleSENSLOGPlus(int logIndex, bool requireTImeout)
+        public byte[] GetDataLoggingPreambleSENSLOGPlus(int logIndex, bool requireTimeout)
         {
             GetDataLoggingPreambleSENSLOGPlus command = new GetDataLoggingPreambleSENSLOGPlus();
             command.LogIndex = (byte)logIndex;
             object output = null;
             commandExecutionService.OpenPort(_systemIndex);
-            if (requireTImeout)
+            if (requireTimeout)
             {
                 commandExecutionService.ExecuteCommandWithTimeout(command, out output, 8000, canFail: true);
             }
@@ -2450,10 +2450,10 @@ namespace ALDEVIA.DeviceCommunication
         {
             GetADCAndEncoderReading command = new GetADCAndEncoderReading();
             command.Channel = (byte)channelNumber;
-            object reponseValue = null;
+            object responseValue = null;
             commandExecutionService.OpenPort(_systemIndex);
-            commandExecutionService.ExecuteCommand(command, out reponseValue);
-            return ConversionUtility.SafeConvertLocalized<Tuple<uint, byte[]>>(reponseValue);
+            commandExecutionService.ExecuteCommand(command, out responseValue);
+            return ConversionUtility.SafeConvertLocalized<Tuple<uint, byte[]>>(responseValue);
         }
     }
 }

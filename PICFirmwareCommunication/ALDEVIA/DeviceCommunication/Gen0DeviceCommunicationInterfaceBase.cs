@@ -37,12 +37,12 @@ namespace ALDEVIA.DeviceCommunication
         /// Copies the profile's calibration page to the backup page. The page is kept only when
         /// the board acknowledges the copy.
         /// </summary>
-        public void SetProfileXEEPromBackupPage(int proifle, int backupPage)
+        public void SetProfileXEEPromBackupPage(int profile, int backupPage)
         {
             OpenPort();
-            if (dll.Create_Back_Up(_deviceHandle, proifle, backupPage) == "0")
+            if (dll.Create_Back_Up(_deviceHandle, profile, backupPage) == "0")
             {
-                _backupPages[proifle] = backupPage;
+                _backupPages[profile] = backupPage;
             }
         }
 

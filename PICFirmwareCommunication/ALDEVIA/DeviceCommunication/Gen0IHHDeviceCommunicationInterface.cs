@@ -579,11 +579,11 @@ namespace ALDEVIA.DeviceCommunication
             dll.Set_ADC_Configuration2(_deviceHandle, (GetProfileXGain(profileNumber) << 4) + adcConfiguration, (byte)profileNumber);
         }
 
-        public int GetProfileXGain(int proifle)
+        public int GetProfileXGain(int profile)
         {
             OpenPort();
             int value = 0;
-            int.TryParse(dll.Read_Channel_Register(_deviceHandle, (byte)proifle, (byte)AdditionalEEPromAddressLUT.SampleRateGain), out value);
+            int.TryParse(dll.Read_Channel_Register(_deviceHandle, (byte)profile, (byte)AdditionalEEPromAddressLUT.SampleRateGain), out value);
             // Bits 4 to 6 hold the gain, for example 0x35 gives 3.
             return (value & 0x70) >> 4;
         }

@@ -1112,8 +1112,7 @@ namespace ALDEVIA.DeviceCommunication
         {
             string value = dll.Set_Unit_Code(_deviceHandle, (int)unitOfMeasure, (byte)profileNumber);
 
-            int test = 0;
-            if (!int.TryParse(value, out test))
+            if (!int.TryParse(value, out _))
             {
                 return;
             }
@@ -1145,7 +1144,7 @@ namespace ALDEVIA.DeviceCommunication
 
         private string SamplingRateForStream { get; set; }
 
-        private string FirmwareVersionForTest { get; set; }
+        private string FirmwareVersionForStream { get; set; }
 
         public void PreStreamingLogic(int profile)
         {
@@ -1153,14 +1152,14 @@ namespace ALDEVIA.DeviceCommunication
             // before streaming starts and the streaming calls stay short.
             SamplingRateForStream = GetProfileXSamplingRate(profile).ToString();
 
-            FirmwareVersionForTest = GetFirmwareVersion();
+            FirmwareVersionForStream = GetFirmwareVersion();
         }
 
         public object GetStreamingDataForProfileX(int profile)
         {
             // CachedBoardType is set only by GetBoardType, so that method must have run on this
             // object before streaming.
-            return dll.Fast_Data_Request(_deviceHandle, 0, 0, CachedBoardType, SamplingRateForStream, FirmwareVersionForTest, (byte)profile);
+            return dll.Fast_Data_Request(_deviceHandle, 0, 0, CachedBoardType, SamplingRateForStream, FirmwareVersionForStream, (byte)profile);
         }
 
         #endregion Retrievals

@@ -20,7 +20,7 @@ namespace ALDEVIA.DeviceCommunication {
         IList<float> GetLoadOfLoadingPointsDirectionX(int sensorOutputNumber, int direction);
         // There seems to be versions of this function in IHH
         int GetProfileXEEPromBackupPage(int profile);
-        void SetProfileXEEPromBackupPage(int proifle, int backupPage);
+        void SetProfileXEEPromBackupPage(int profile, int backupPage);
         float GetFullscaleLoadDirectionX(int sensorOutputNumber, int direction);
         int GetProfileXNumberOfLoadingPoints(int sensorOutputNumber);
         UnitsOfMeasure GetProfileXUnitOfMeasure(int profileNumber);
@@ -43,7 +43,7 @@ namespace ALDEVIA.DeviceCommunication {
         void PostStreamingLogic(int profile);
         // These were implemented by the ihh interface underbeneath the gen0 device communication layer
         void SetProfileXGain(int profile, int value);
-        int GetProfileXGain(int proifle);
+        int GetProfileXGain(int profile);
 
        
     }

@@ -444,12 +444,12 @@ namespace ALDEVIA.DeviceCommunication
         public event EventHandler<LogDownloadUpdateEventArgs> LogDownloadUpdate;
 
         /// <summary>
-        /// The indexer adds a new key when ioIONumber is outside 0 to 3, while GDDIF throws
+        /// The indexer adds a new key when ioNumber is outside 0 to 3, while GDDIF throws
         /// KeyNotFoundException for keys that were never set.
         /// </summary>
-        public void SDDIF(int ioIONumber, int keyToSet)
+        public void SDDIF(int ioNumber, int keyToSet)
         {
-            ioFunctions[ioIONumber] = keyToSet;
+            ioFunctions[ioNumber] = keyToSet;
         }
 
         public int DACOutputState { get; set; }

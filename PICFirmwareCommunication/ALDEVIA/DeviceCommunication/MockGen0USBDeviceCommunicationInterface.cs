@@ -396,7 +396,7 @@ namespace ALDEVIA.DeviceCommunication
             throw new NotImplementedException();
         }
 
-        public int GetProfileXGain(int proifle)
+        public int GetProfileXGain(int profile)
         {
             throw new NotImplementedException();
         }
@@ -406,7 +406,7 @@ namespace ALDEVIA.DeviceCommunication
             throw new NotImplementedException();
         }
 
-        public void SetProfileXEEPromBackupPage(int proifle, int backupPage)
+        public void SetProfileXEEPromBackupPage(int profile, int backupPage)
         {
             throw new NotImplementedException();
         }

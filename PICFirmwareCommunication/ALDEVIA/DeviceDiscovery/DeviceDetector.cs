@@ -354,13 +354,13 @@ namespace ALDEVIA.DeviceDiscovery
         internal void RemoveDeviceEntry(string modelNumber, string instrumentSerialNumber)
         {
             // Matches on model and serial together; only the first match is removed.
-            DeviceEntry tooRemove = this.currentDevices.FirstOrDefault(x => x.modelNumber == modelNumber && x.serialNumber == instrumentSerialNumber);
-            if(tooRemove != null)
+            DeviceEntry toRemove = this.currentDevices.FirstOrDefault(x => x.modelNumber == modelNumber && x.serialNumber == instrumentSerialNumber);
+            if(toRemove != null)
             {
                 // Works on a copy and swaps it in, so anyone enumerating the old list is not
                 // disturbed.
                 var deviceEntries = currentDevices.ToList();
-                deviceEntries.Remove(tooRemove);
+                deviceEntries.Remove(toRemove);
                 this._currentDevices = deviceEntries;
             }
         }

@@ -83,13 +83,13 @@ namespace ALDEVIA.Devices
         {
             if (GetItemNumber() == "FMW00035" || GetItemNumber() == "FMW00036")
             {
-                int channelNumberComplement = GetProfileNumberForChannel(channelNumber);
-                return DigitalAttributeBase.GetProfileXDirectionType(channelNumberComplement, direction);
+                int profileNumber = GetProfileNumberForChannel(channelNumber);
+                return DigitalAttributeBase.GetProfileXDirectionType(profileNumber, direction);
             }
             else if (GetFirmwareVersionMajor() > 4)
             {
-                int channelNumberComplement = GetProfileNumberForChannel(channelNumber);
-                return DigitalAttributeBase.GetProfileXDirectionType(channelNumberComplement, direction);
+                int profileNumber = GetProfileNumberForChannel(channelNumber);
+                return DigitalAttributeBase.GetProfileXDirectionType(profileNumber, direction);
             }
             else
             {

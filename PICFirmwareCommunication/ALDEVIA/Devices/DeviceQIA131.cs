@@ -202,8 +202,8 @@ namespace ALDEVIA.Devices
 
         public void SetChannelXUnitOfMeasure(int channelNumber, UnitsOfMeasure value)
         {
-            int lookupTableKey = GetProfileNumberForChannel(channelNumber);
-            DigitalAttributeBase.SetProfileXUnitOfMeasure(value, lookupTableKey);
+            int profileNumber = GetProfileNumberForChannel(channelNumber);
+            DigitalAttributeBase.SetProfileXUnitOfMeasure(value, profileNumber);
             RaisePropertyChanged("UnitOfMeasure");
         }
 

@@ -20,16 +20,16 @@ namespace ALDEVIA.Devices
             }
         }
 
-        public string GetProfileXCurrentInput(int profieNumber)
+        public string GetProfileXCurrentInput(int profileNumber)
         {
             // Returns the cached value with no device read, so it reflects only the
             // construction-time read and later successful sets.
-            return GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profieNumber).CurrentInput;
+            return GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profileNumber).CurrentInput;
         }
 
-        public void SetProfileXCurrentInput(string value, int profileNUmber)
+        public void SetProfileXCurrentInput(string value, int profileNumber)
         {
-            var profileToSet = GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profileNUmber);
+            var profileToSet = GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profileNumber);
             var keyToWrite = profileToSet.CurrentInputLUT.DetermineKeyFromValue(value);
   
             // A null key means the value is not in the table; then nothing is written and the
@@ -37,9 +37,9 @@ namespace ALDEVIA.Devices
             if (keyToWrite != null)
             {
                 var dciToUse = DCI as IFirmwareVersion2CommunicationInterface;
-                dciToUse.SetProfileXCurrentInput(profileNUmber, keyToWrite);
+                dciToUse.SetProfileXCurrentInput(profileNumber, keyToWrite);
                 // The cache is updated only after the device write, so it matches what was sent.
-                GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profileNUmber).CurrentInput = value;
+                GetProfileCalibrationModel<ISupportCurrentInputProfileCalibrationModel>(profileNumber).CurrentInput = value;
             }
         }
     }

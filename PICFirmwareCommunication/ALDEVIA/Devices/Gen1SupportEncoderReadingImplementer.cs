@@ -19,8 +19,8 @@ namespace ALDEVIA.Devices
       }
       public string GetChannelXEncoderSamplingRate(int channelNumber, CommonLookUpTable lut)
       {
-         int hexResult = (DCI as IFirmwareVersion2CommunicationInterface).GetProfileXEncoderSamplingRate(channelNumber);
-         return lut.DetermineValueFromKey(hexResult);
+         int key = (DCI as IFirmwareVersion2CommunicationInterface).GetProfileXEncoderSamplingRate(channelNumber);
+         return lut.DetermineValueFromKey(key);
       }
 
       public List<string> GetPossibleEncoderSamplingRateValues(CommonLookUpTable lut)

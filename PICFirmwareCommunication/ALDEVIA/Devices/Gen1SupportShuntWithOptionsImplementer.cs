@@ -22,14 +22,14 @@ namespace ALDEVIA.Devices
 
       public string GetShuntValue(CommonLookUpTable lut)
       {
-         int hexResult = (DCI as IFirmwareVersion2CommunicationInterface).GetDeviceChannelShuntSwitch();
-         return lut.DetermineValueFromKey(hexResult);
+         int key = (DCI as IFirmwareVersion2CommunicationInterface).GetDeviceChannelShuntSwitch();
+         return lut.DetermineValueFromKey(key);
       }
 
       public void SetShuntValue(string shuntValue, CommonLookUpTable lut)
       {
-         int hexResult = lut.DetermineKeyFromValue(shuntValue);
-         (DCI as IFirmwareVersion2CommunicationInterface).SetDeviceChannelShuntSwitch(hexResult);
+         int key = lut.DetermineKeyFromValue(shuntValue);
+         (DCI as IFirmwareVersion2CommunicationInterface).SetDeviceChannelShuntSwitch(key);
       }
    }
 }

@@ -40,9 +40,9 @@ namespace ALDEVIA.Devices
          if (TEDSData == null)
             return null;
 
-         int lowAddressAsHex = lowAddress * 32;
+         int byteOffset = lowAddress * 32;
 
-         return TEDSData.Skip(lowAddressAsHex).Take(32).ToArray();
+         return TEDSData.Skip(byteOffset).Take(32).ToArray();
       }
 
       public uint GetTEDSEngineeringUnit()

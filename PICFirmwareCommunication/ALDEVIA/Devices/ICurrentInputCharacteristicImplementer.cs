@@ -3,7 +3,7 @@ namespace ALDEVIA.Devices {
         /// <summary>
         /// Current input is exchanged as a string value.
         /// </summary>
-        string GetProfileXCurrentInput(int profieNumber);
-        void SetProfileXCurrentInput(string value, int profileNUmber);
+        string GetProfileXCurrentInput(int profileNumber);
+        void SetProfileXCurrentInput(string value, int profileNumber);
     }
 }

@@ -8,29 +8,29 @@ namespace PICFirmwareCommunication.PayLoadConversion
         public override object ConvertValue(byte[] responseData, int payloadSize)
         {
             var commBufferSize = responseData.Length;
-            var responseAsAscii = string.Empty;
+            var responseAsHex = string.Empty;
 
             for (int dataIndex = commBufferSize - payloadSize - 1; dataIndex < commBufferSize - 1; dataIndex++)
             {
                 var hexValue = responseData[dataIndex].ToString("X2");
-                responseAsAscii += hexValue;
+                responseAsHex += hexValue;
             }
 
-            return responseAsAscii;
+            return responseAsHex;
         }
 
         public override object ConvertValueResponseIsPayload(byte[] responseData)
         {
             var commBufferSize = responseData.Length;
-            var responseAsAscii = string.Empty;
+            var responseAsHex = string.Empty;
 
             for (int dataIndex = 0; dataIndex < commBufferSize; dataIndex++)
             {
                 var hexValue = responseData[dataIndex].ToString("X2");
-                responseAsAscii += hexValue;
+                responseAsHex += hexValue;
             }
 
-            return responseAsAscii;
+            return responseAsHex;
         }
     }
 }

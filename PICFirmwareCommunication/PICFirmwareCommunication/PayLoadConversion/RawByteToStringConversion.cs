@@ -11,14 +11,14 @@ namespace PICFirmwareCommunication.PayLoadConversion
         public override object ConvertValue(byte[] responseData, int payloadSize)
         {
             var commBufferSize = responseData.Length;
-            var responseAsHex = string.Empty;
+            var responseAsDecimal = string.Empty;
 
             for (int dataIndex = commBufferSize - payloadSize - 1; dataIndex < commBufferSize - 1; dataIndex++)
             {
-                responseAsHex += responseData[dataIndex].ToString();
+                responseAsDecimal += responseData[dataIndex].ToString();
             }
 
-            return responseAsHex;
+            return responseAsDecimal;
         }
     }
 }

@@ -8,8 +8,8 @@ namespace PICFirmwareCommunication.PayLoadConversion
         public override object ConvertValue(byte[] responseData, int payloadSize)
         {
             // Only the first payload byte is returned.
-            var commBufferSize = responseData.Length - payloadSize - 1;
-            return responseData[commBufferSize];            
+            var payloadStart = responseData.Length - payloadSize - 1;
+            return responseData[payloadStart];            
         }
     }
 }

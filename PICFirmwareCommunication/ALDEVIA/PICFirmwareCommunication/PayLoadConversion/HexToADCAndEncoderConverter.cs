@@ -26,8 +26,8 @@ namespace ALDEVIA.PICFirmwareCommunication.PayLoadConversion {
             // The bytes are reversed so that BitConverter, on a little-endian machine, reads them
             // as big-endian. An ADC half shorter than 4 bytes is placed at the end, so the leading
             // bytes stay zero.
-            var actualADCHexString = BitConverter.ToUInt32(actualADCHex.Reverse().ToArray(), 0);
-            return Tuple.Create(actualADCHexString, actualEncoderHex);
+            var adcValue = BitConverter.ToUInt32(actualADCHex.Reverse().ToArray(), 0);
+            return Tuple.Create(adcValue, actualEncoderHex);
         }
 
         /// <summary>
@@ -46,8 +46,8 @@ namespace ALDEVIA.PICFirmwareCommunication.PayLoadConversion {
             for (var j = len / 2; j < len; j++) {
                 actualEncoderHex[j - len / 2] = responseData[j];
             }
-            var actualADCHexString = BitConverter.ToUInt32(actualADCHex, 0);
-            return Tuple.Create(actualADCHexString, actualEncoderHex);
+            var adcValue = BitConverter.ToUInt32(actualADCHex, 0);
+            return Tuple.Create(adcValue, actualEncoderHex);
         }
     }
 }

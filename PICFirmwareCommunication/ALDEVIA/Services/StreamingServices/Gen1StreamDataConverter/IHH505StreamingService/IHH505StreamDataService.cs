@@ -73,13 +73,13 @@ namespace ALDEVIA.Services.StreamingServices.Gen1StreamDataConverter.IHH505Strea
             StreamDataPoint sp = new StreamDataPoint();
             uint adcValue = ConvertHexToADC(low, middle, high);
 
-            double temp_CWValue = this.adcConverter.ConvertADC(adcValue);
+            double convertedValue = this.adcConverter.ConvertADC(adcValue);
             // When direction 1 is configured as negative, the value is flipped so that direction 1
             // reads as positive.
             if (!this.direction1IsPositive) {
-                temp_CWValue = -temp_CWValue;
+                convertedValue = -convertedValue;
             }
-            sp.ConvertedValue = temp_CWValue.ToString();
+            sp.ConvertedValue = convertedValue.ToString();
 
             sp.ChannelNumber = 0.ToString();
             sp.ADCValue = adcValue;
