@@ -46,10 +46,7 @@ Partial Public Class USB_DLL
                     HighByte = Address2
                     LowByte = Address1
                     Write_EEPROM_Register(DeviceHandle, Convert.ToByte("92", 16), HighByte, LowByte)
-                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then
-                        Set_Source_IP_Address = "Error"
-                        Exit Function
-                    End If
+                    If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
 
                     HighByte = Address4
                     LowByte = Address3
@@ -171,15 +168,9 @@ Partial Public Class USB_DLL
         End If
 
         Write_Memory_Register(DeviceHandle, MemoryLocation1, 0)
-        If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then
-            Reset_Angle = "Error"
-            Exit Function
-        End If
+        If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
         Write_Memory_Register(DeviceHandle, MemoryLocation2, 0)
-        If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then
-            Reset_Angle = "Error"
-            Exit Function
-        End If
+        If WriteStatus <> "Finished" Or ReadStatus <> "Finished" Then Return "Error"
         Write_Memory_Register(DeviceHandle, MemoryLocation3, 0)
 
         If WriteStatus <> "Finished" Then

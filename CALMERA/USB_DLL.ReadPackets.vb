@@ -540,13 +540,8 @@ Partial Public Class USB_DLL
                 Return False
             End If
             FTD2XX.FTGetStatus()
-            If _FT_Status <> 0 Then
-                _DeviceStatus = _FT_Status
-                _ErrorDescription = GetErrorDescription(_DeviceStatus)
-                Return False
-            End If
-        Loop Until _FT_RxQ_Bytes >= 1
-        FTD2XX.FTRead(1)
+        Loop Until _FT_Status <> 0 Or _FT_RxQ_Bytes >= 1
+        If _FT_Status = 0 Then FTD2XX.FTRead(1)
         If _FT_Status <> 0 Then
             _DeviceStatus = _FT_Status
             _ErrorDescription = GetErrorDescription(_DeviceStatus)
