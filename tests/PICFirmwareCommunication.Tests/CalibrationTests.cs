@@ -79,6 +79,14 @@ namespace PICFirmwareCommunication.Tests
         }
 
         [Fact]
+        public void CountsTheLoadingPointsOfTheQIA131ProfileAskedFor()
+        {
+            var qia131 = DeviceFile.Detect<DeviceQIA131>("[device]\nserial = FT3\nprotocol = qia\nmodel = QIA131\n01 06 = 02\n01 0a 00 = 03\n03 17 00 = 02\n03 17 03 = 04\n");
+
+            Assert.Equal(2, qia131.GetProfileXNumberOfLoadingPoints(0));
+        }
+
+        [Fact]
         public void Gen0BoardConvertsOnTheLineOfAPointJustSet()
         {
             var repository = new DeviceRepository();

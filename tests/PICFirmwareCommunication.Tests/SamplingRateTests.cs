@@ -21,5 +21,15 @@ namespace PICFirmwareCommunication.Tests
             Assert.Equal("400", usb225.GetChannelXSamplingRate(0));
             Assert.Equal("400", ((DeviceUSB225)new DeviceRepository().DetectDevices().First()).GetChannelXSamplingRate(0));
         }
+
+        [Fact]
+        public void ReadsAQIA128ProfileRateBackByTheSameProfileNumber()
+        {
+            var qia128 = DeviceFile.Detect<DeviceQIA128>("[device]\nserial = FT8\nprotocol = qia\nmodel = QIA128\n01 06 = 02\n01 0a 00 = 03\n01 0a 01 = 00\n");
+
+            qia128.SetProfileXSamplingRate(0, "500");
+
+            Assert.Equal("500", qia128.GetProfileXSamplingRate(0));
+        }
     }
 }

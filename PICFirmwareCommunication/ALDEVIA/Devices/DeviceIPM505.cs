@@ -97,7 +97,7 @@ namespace ALDEVIA.Devices
             // The profile number is translated before use, the same as with the channel-based
             // methods.
             var translatedProfileNumber = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetAllLoadingPointsForDirection(CalibrationDirections.Positive, translatedProfileNumber);
+            return DigitalAttributeBase.GetAllLoadingPointsForDirection(direction, translatedProfileNumber);
         }
 
         public LoadingPoint GetProfileXLoadingPoint(int profileNumber, int calibrationPoint, CalibrationDirections direction)

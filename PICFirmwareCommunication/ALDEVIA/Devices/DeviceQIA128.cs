@@ -155,13 +155,9 @@ namespace ALDEVIA.Devices
             return DigitalAttributeBase.GetNumberOfLoadingPoints(profileNumber);
         }
 
-        /// <summary>
-        /// The argument is translated as a channel number before it is used as the profile index.
-        /// </summary>
         public string GetProfileXSamplingRate(int profileNumber)
         {
-            int IndexForProfile = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetProfileXSamplingRate(IndexForProfile);
+            return DigitalAttributeBase.GetProfileXSamplingRate(profileNumber);
         }
 
         public UnitsOfMeasure GetProfileXUnitOfMeasure(int profileNumber)

@@ -130,13 +130,9 @@ namespace ALDEVIA.Devices
             return DigitalAttributeBase.GetLoadingPoint(calibrationPoint, direction, profileNumber);
         }
 
-        /// <summary>
-        /// The argument is translated as a channel number before it is used as the profile index.
-        /// </summary>
         public int GetProfileXNumberOfLoadingPoints(int profileNumber)
         {
-            int indexForProfile = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetNumberOfLoadingPoints(indexForProfile);
+            return DigitalAttributeBase.GetNumberOfLoadingPoints(profileNumber);
         }
 
         public string GetProfileXSamplingRate(int profileNumber)
