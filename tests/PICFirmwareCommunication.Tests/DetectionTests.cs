@@ -55,5 +55,26 @@ instrument serial = 2002
 
             Assert.Empty(new DeviceRepository().DetectDevices());
         }
+
+        [Fact]
+        public void DetectsWhileTheDetectorThreadRuns()
+        {
+            DeviceFile.Attach(USB225);
+            var detector = new ALDEVIA.DeviceDiscovery.DeviceDetector();
+            int found = 0;
+            detector.DeviceEntryDiscovered += (sender, entry) => found++;
+            detector.StartDetectorOnSeperateThread();
+            try
+            {
+                System.Threading.Thread.Sleep(100);
+                detector.DetecDevicesSync();
+            }
+            finally
+            {
+                detector.StopDetection();
+            }
+
+            Assert.Equal(1, found);
+        }
     }
 }

@@ -31,6 +31,7 @@ namespace ALDEVIA.DeviceDiscovery
             
         }
         private bool _detectionIsRunning = false;
+        private bool _detectorThreadIsRunning = false;
         public bool detectionIsRunning
         {
             get => _detectionIsRunning;
@@ -426,6 +427,7 @@ namespace ALDEVIA.DeviceDiscovery
         {
             // Ends ThreadedDetectorLoop, and also lets a new detection pass start while one is
             // still running.
+            this._detectorThreadIsRunning = false;
             this._detectionIsRunning = false;
         }
 
@@ -438,9 +440,9 @@ namespace ALDEVIA.DeviceDiscovery
 
         private void ThreadedDetectorLoop()
         {
-            this._detectionIsRunning = true;
+            this._detectorThreadIsRunning = true;
             // Only sleeps in 2 s steps; no detection runs from this loop.
-            while (this._detectionIsRunning)
+            while (this._detectorThreadIsRunning)
             {
                 Thread.Sleep(2000);
             }
