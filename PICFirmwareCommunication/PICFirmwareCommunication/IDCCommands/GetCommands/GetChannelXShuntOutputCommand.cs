@@ -15,7 +15,7 @@ namespace PICFirmwareCommunication.IDCCommands.GetCommands
             _commandHigh = 0x01;
             _commandLow = 0x1E;
             SendSize = 6;
-            ReceiveSize = 10;
+            ReceiveSize = 9;
             PayloadSize = 4;
             ArgumentSize = 1;
             returnValueConverter = new HexToUIntConverter();

@@ -4,7 +4,7 @@ using PICFirmwareCommunication.PayLoadConversion;
 namespace PICFirmwareCommunication.IDCCommands.GetCommands
 {
     /// <summary>
-    /// SendSize is 6 with no arguments declared, so frame byte 4 is left at zero.
+    /// SendSize is 6 with one argument byte, as in the Set; it is left at zero.
     /// </summary>
     internal class GetSensorBridgeResistanceCommand : CommandBase
     {
@@ -14,8 +14,9 @@ namespace PICFirmwareCommunication.IDCCommands.GetCommands
             _commandHigh = 0x01;
             _commandLow = 0x13;
             SendSize = 6;
-            ReceiveSize = 10;
+            ReceiveSize = 9;
             PayloadSize = 4;
+            ArgumentSize = 1;
             returnValueConverter = new HexToIntegerConverter();
         }
     }

@@ -17,7 +17,7 @@ namespace PICFirmwareCommunication.IDCCommands.SetCommands
             SendSize = 0x10;
             ReceiveSize = 0x06;
             PayloadSize = 10;
-            ArgumentSize = 11;
+            ArgumentSize = 1;
             returnValueConverter = new NullConverter();
         }
 

@@ -17,7 +17,7 @@ namespace PICFirmwareCommunication.IDCCommands.SetCommands
             SendSize = 0x07;
             ReceiveSize = 0x06;
             PayloadSize = 1;
-            ArgumentSize = 2;
+            ArgumentSize = 1;
             returnValueConverter = new NullConverter();
         }
 

@@ -15,7 +15,7 @@ namespace PICFirmwareCommunication.IDCCommands.SetCommands
             SendSize = 0x06;
             ReceiveSize = 0x05;
             PayloadSize = 1;
-            ArgumentSize = 1;
+            ArgumentSize = 0;
             returnValueConverter = new NullConverter();
         }
     }

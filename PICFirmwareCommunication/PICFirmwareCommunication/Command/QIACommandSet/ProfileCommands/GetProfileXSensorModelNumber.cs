@@ -10,13 +10,13 @@ namespace PICFirmwareCommunication.Command.QIACommandSet.ProfileCommands
         public byte Profile { get; set; }
 
         /// <summary>
-        /// Codes 3/2 are also used by GetProfileXSensorOutputType. This class reads 4 bytes as
-        /// ASCII, while that one reads 1 unsigned byte.
+        /// Codes 3/3, between the output type (3/2) and the item number (3/4). The 4 bytes are read
+        /// as ASCII.
         /// </summary>
         public override void InitializeProperties()
         {
             _commandHigh = 3;
-            _commandLow = 2;
+            _commandLow = 3;
             SendSize = 6;
             ReceiveSize = 9;
             PayloadSize = 4;

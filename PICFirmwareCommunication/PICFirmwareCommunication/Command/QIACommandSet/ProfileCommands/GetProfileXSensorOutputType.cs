@@ -9,8 +9,8 @@ namespace PICFirmwareCommunication.Command.QIACommandSet.ProfileCommands
         public byte Profile { get; set; }
 
         /// <summary>
-        /// Same codes 3/2 as GetProfileXSensorModelNumber, but this class expects a 1-byte payload,
-        /// so the reply is 6 bytes rather than 9.
+        /// Codes 3/2, the Get of SetProfileXSensorOutputType (4/2). The 1-byte payload makes the
+        /// reply 6 bytes.
         /// </summary>
         public override void InitializeProperties()
         {

@@ -3,8 +3,8 @@ using PICFirmwareCommunication.PayLoadConversion;
 namespace PICFirmwareCommunication.Command.QIACommandSet.ProfileCommands
 {
     /// <summary>
-    /// Opcode 0x04/0x01, shared with SetProfileXOutputUnitType. Here the payload is two bytes while
-    /// SendSize stays at 7.
+    /// Opcode 0x04/0x01, shared with SetProfileXOutputUnitType. Here the payload is two bytes, so
+    /// 5 + 1 + 2 = 8 bytes are sent.
     /// </summary>
     internal class SetProfileXSensorType : CommandBase, ISupportProfile
     {
@@ -14,7 +14,7 @@ namespace PICFirmwareCommunication.Command.QIACommandSet.ProfileCommands
         {
             _commandHigh = 0x04;
             _commandLow = 0x01;
-            SendSize = 7;
+            SendSize = 8;
             ReceiveSize = 5;
             PayloadSize = 2;
             ArgumentSize = 1;
