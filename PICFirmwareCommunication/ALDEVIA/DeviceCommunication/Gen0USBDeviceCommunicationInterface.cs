@@ -750,9 +750,9 @@ namespace ALDEVIA.DeviceCommunication
             // called before this method on each sample; previousAngle only changes there.
             if (_currentAngle < previousAngle)
             {
-                // A drop of at most 200000 counts as turning backwards, so the speed is made
+                // A drop of at most 20000 counts as turning backwards, so the speed is made
                 // negative.
-                if (Math.Abs(_currentAngle - previousAngle) <= 200000)
+                if (Math.Abs(_currentAngle - previousAngle) <= 20000)
                 {
                     currentRPMValue *= -1d;
                 }

@@ -151,8 +151,8 @@ namespace PICFirmwareCommunication.SerialCommunicationMedium
         }
 
         /// <summary>
-        /// The receive size is taken from the bytes already waiting before the write. When nothing
-        /// is waiting, it falls back to 5, the size of a reply with no payload.
+        /// The bytes already waiting are drained before the write, so the receive size is their
+        /// count, for data still in flight, plus 5, the size of a reply with no payload.
         /// </summary>
         public byte[] ExecuteCommandReturnRawByteValues(CommandBase command)
         {
@@ -160,13 +160,7 @@ namespace PICFirmwareCommunication.SerialCommunicationMedium
             {
                 uint serialInBuffer = 0;
                 FTDIDevice.GetRxBytesAvailable(ref serialInBuffer);
-                command.ReceiveSize = (int)serialInBuffer;
-
-                if (command.ReceiveSize == 0)
-                {
-                    command.ReceiveSize = 5;
-                }
-            
+                command.ReceiveSize = (int)serialInBuffer + 5;
 
                 byte[] cmdResponse = null;
                 RunExecutionNoValidty(_deviceHandle, command, ref cmdResponse);

@@ -31,8 +31,7 @@ namespace ALDEVIA.PICFirmwareCommunication.PayLoadConversion {
         }
 
         /// <summary>
-        /// Unlike ConvertValue, this method reads the ADC half without reversing it, so it is read
-        /// in machine (little-endian) byte order.
+        /// The whole array is the payload; the ADC half is read big-endian, as in ConvertValue.
         /// </summary>
         public override object ConvertValueResponseIsPayload(byte[] responseData) {
             var len = responseData.Length;
@@ -40,13 +39,13 @@ namespace ALDEVIA.PICFirmwareCommunication.PayLoadConversion {
             var actualADCHex = new byte[4];
             var actualEncoderHex = new byte[4];
             for (var i = 0; i < len / 2; i++) {
-                actualADCHex[i] = responseData[i];
+                actualADCHex[i - len / 2 + 4] = responseData[i];
             }
 
             for (var j = len / 2; j < len; j++) {
                 actualEncoderHex[j - len / 2] = responseData[j];
             }
-            var adcValue = BitConverter.ToUInt32(actualADCHex, 0);
+            var adcValue = BitConverter.ToUInt32(actualADCHex.Reverse().ToArray(), 0);
             return Tuple.Create(adcValue, actualEncoderHex);
         }
     }
