@@ -78,12 +78,14 @@ namespace PICFirmwareCommunication.Tests
             Assert.Empty(negative);
         }
 
-        [Fact]
-        public void CountsTheLoadingPointsOfTheQIA131ProfileAskedFor()
+        [Theory]
+        [InlineData("QIA131")]
+        [InlineData("IDC250")]
+        public void CountsTheLoadingPointsOfTheProfileAskedFor(string model)
         {
-            var qia131 = DeviceFile.Detect<DeviceQIA131>("[device]\nserial = FT3\nprotocol = qia\nmodel = QIA131\n01 06 = 02\n01 0a 00 = 03\n03 17 00 = 02\n03 17 03 = 04\n");
+            dynamic device = DeviceFile.Detect<Device>("[device]\nserial = FT3\nprotocol = qia\nmodel = " + model + "\n01 06 = 02\n01 0a 00 = 03\n03 17 00 = 02\n03 17 03 = 04\n");
 
-            Assert.Equal(2, qia131.GetProfileXNumberOfLoadingPoints(0));
+            Assert.Equal(2, device.GetProfileXNumberOfLoadingPoints(0));
         }
 
         [Fact]

@@ -73,13 +73,11 @@ namespace ALDEVIA.Devices
 
         public IEnumerable<LoadingPoint> GetProfileXAllLoadingPointsForDirection(int profileNumber, CalibrationDirections direction)
         {
-            int translatedValue = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetAllLoadingPointsForDirection(direction, translatedValue);
+            return DigitalAttributeBase.GetAllLoadingPointsForDirection(direction, profileNumber);
         }
 
         public LoadingPoint GetProfileXLoadingPoint(int profileNumber, int calibrationPoint, CalibrationDirections direction)
         {
-            // Unlike its siblings, this passes profileNumber through without translating it.
             return DigitalAttributeBase.GetLoadingPoint(calibrationPoint, direction, profileNumber);
         }
 
@@ -97,14 +95,12 @@ namespace ALDEVIA.Devices
 
         public int GetProfileXNumberOfLoadingPoints(int profileNumber)
         {
-            int translatedValue = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetNumberOfLoadingPoints(translatedValue);
+            return DigitalAttributeBase.GetNumberOfLoadingPoints(profileNumber);
         }
 
         public UnitsOfMeasure GetProfileXUnitOfMeasure(int profileNumber)
         {
-            int translatedValue = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetProfileXUnitOfMeasure(translatedValue);
+            return DigitalAttributeBase.GetProfileXUnitOfMeasure(profileNumber);
         }
 
         public double GetChannelXReading(int channelNumber)
@@ -177,8 +173,7 @@ namespace ALDEVIA.Devices
 
         public string GetProfileXSamplingRate(int profileNumber)
         {
-            int translatedValue = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetProfileXSamplingRate(translatedValue);
+            return DigitalAttributeBase.GetProfileXSamplingRate(profileNumber);
         }
 
         public override IEnumerable<string> GetAvailableProfilesForChannel(int channelNumber)

@@ -94,28 +94,22 @@ namespace ALDEVIA.Devices
 
         public IEnumerable<LoadingPoint> GetProfileXAllLoadingPointsForDirection(int profileNumber, CalibrationDirections direction)
         {
-            // The profile number is translated before use, the same as with the channel-based
-            // methods.
-            var translatedProfileNumber = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetAllLoadingPointsForDirection(direction, translatedProfileNumber);
+            return DigitalAttributeBase.GetAllLoadingPointsForDirection(direction, profileNumber);
         }
 
         public LoadingPoint GetProfileXLoadingPoint(int profileNumber, int calibrationPoint, CalibrationDirections direction)
         {
-            // No translation here: profileNumber is passed on exactly as given.
             return DigitalAttributeBase.GetLoadingPoint(calibrationPoint, direction, profileNumber);
         }
 
         public int GetProfileXNumberOfLoadingPoints(int profileNumber)
         {
-            var translatedProfileNumber = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetNumberOfLoadingPoints(translatedProfileNumber);
+            return DigitalAttributeBase.GetNumberOfLoadingPoints(profileNumber);
         }
 
         public UnitsOfMeasure GetProfileXUnitOfMeasure(int profileNumber)
         {
-            var translatedProfileNumber = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetProfileXUnitOfMeasure(translatedProfileNumber);
+            return DigitalAttributeBase.GetProfileXUnitOfMeasure(profileNumber);
         }
 
         /// <summary>
@@ -184,8 +178,7 @@ namespace ALDEVIA.Devices
 
         public string GetProfileXSamplingRate(int profileNumber)
         {
-            var translatedProfileNumber = TranslateChannelNumberToProfileNumber(profileNumber);
-            return DigitalAttributeBase.GetProfileXSamplingRate(translatedProfileNumber);
+            return DigitalAttributeBase.GetProfileXSamplingRate(profileNumber);
         }
 
         /// <summary>
